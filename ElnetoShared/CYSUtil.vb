@@ -23,10 +23,15 @@ Namespace ElnetoShared
         End Function
 
         ''' <summary>Shows the message (logging it first) and returns the button the user chose.</summary>
-        Public Shared Function YSUtil_MsgBox(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String) As MsgBoxResult
+        Public Shared Function YSUtil_MsgBox(ByVal prompt As String, Optional ByVal buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal title As String = "") As MsgBoxResult
             Dim logger As New CLog
             logger.SaveMessage(m_productName, title, prompt, False)
             Return MsgBox(prompt, buttons, title)
+        End Function
+
+        ''' <summary>The type name of an Outlook or Redemption object, such as MailItem or RDOMail.</summary>
+        Public Shared Function OutlookTypeName(ByVal item As Object) As String
+            Return TypeName(item)
         End Function
 
         ''' <summary>Gives the form the maker's colours and font.</summary>

@@ -1,4 +1,5 @@
 Imports ElnetoShared
+Imports ElnetoShared.CYSUtil
 Imports System.IO
 
 ''' <summary>

@@ -18,12 +18,12 @@ Public Class frmPleaseWait
 
 	Private Sub frmPleaseWait_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-		SperryShared.CYSUtil.YSUtil_SetTheme(Me)
+		ElnetoShared.CYSUtil.YSUtil_SetTheme(Me)
 
 		m_startTime = DateTime.Now
 		' Read from the stored application settings on every load. With no stored value it is 20
 		' seconds.
-		m_waitTimeInSeconds = GetSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WaitTimeInSeconds", 20)
+		m_waitTimeInSeconds = GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WaitTimeInSeconds", 20)
 		WriteToLog("frmPleaseWait.Load", "Starting wait for file " & m_waitOnFile)
 
 		If WaitOnFile <> "" Then
@@ -42,7 +42,7 @@ Public Class frmPleaseWait
 
 		' -1 means no progress has been stored. Only exactly 100 ends the wait early. Values 1 to
 		' 99 move the bar, which stays in its default 0 to 100 range.
-		Dim progress As Integer = GetSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "OCRProgress", -1)
+		Dim progress As Integer = GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "OCRProgress", -1)
 		If progress = 100 Then
 			m_timer.Stop()
 			WriteToLog("WaitForFile", "Progress on exit: " & progress)
@@ -75,13 +75,13 @@ Public Class frmPleaseWait
 		Exit Sub
 
 ErrorHandler:
-		SperryShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, m_section & ".frmPleaseWait.Timer.Tick")
+		ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, m_section & ".frmPleaseWait.Timer.Tick")
 
 	End Sub
 
 	Private Sub WriteToLog(ByRef moduleName As String, ByRef message As String)
 		'Create instance of the class CLog  
-		Dim logger As New SperryShared.CLog
+		Dim logger As New ElnetoShared.CLog
 		logger.SaveMessage(m_section, moduleName, message, False)
 		logger = Nothing
 	End Sub

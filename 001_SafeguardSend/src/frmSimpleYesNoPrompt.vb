@@ -84,8 +84,8 @@ Friend Class frmSimpleYesNoPrompt
 
 	Private Sub frmSimpleYesNoPrompt_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 		
-		SaveSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeHeight", CStr(Me.Size.Height))
-		SaveSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeWidth", CStr(Me.Size.Width))
+		SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeHeight", CStr(Me.Size.Height))
+		SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeWidth", CStr(Me.Size.Width))
 	End Sub
 	
     Private Sub frmSimpleYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
@@ -100,8 +100,8 @@ Friend Class frmSimpleYesNoPrompt
         Dim windowWidth As Integer
         Dim windowSize As System.Drawing.Size
 
-		SperryShared.CYSUtil.YSUtil_SetTheme(Me)
-		SperryShared.CYSUtil.YSUtil_CenterForm(Me)
+		ElnetoShared.CYSUtil.YSUtil_SetTheme(Me)
+		ElnetoShared.CYSUtil.YSUtil_CenterForm(Me)
 
         SetControlsWithLocalStrings()
 
@@ -148,8 +148,8 @@ Friend Class frmSimpleYesNoPrompt
 
 		' 0 means no size is stored, and both dimensions must be positive to replace the designer
 		' size. This runs after centring, so the restored size keeps the centred top-left corner.
-		windowHeight = GetSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeHeight", 0)
-		windowWidth = GetSetting(SperryShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeWidth", 0)
+		windowHeight = GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeHeight", 0)
+		windowWidth = GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "WindowSizeWidth", 0)
 		If windowHeight > 0 And windowWidth > 0 Then
 			windowSize = New System.Drawing.Size(windowWidth, windowHeight)
 			Me.Size = windowSize
@@ -169,7 +169,7 @@ Friend Class frmSimpleYesNoPrompt
         Exit Sub
 
 ErrorHandler:
-		SperryShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend" & "frmYesNoPrompt.Form_Load")
+		ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend" & "frmYesNoPrompt.Form_Load")
 		
 	End Sub
 	

@@ -267,7 +267,7 @@ errHandler:
                     CheckDuplicateEliminators(section, friendlyName)
                 Else
                     lineNumber = 16
-                    If Not AllowedToRun(section, friendlyName, addInId) Then
+                    If Not AllowedToRun(friendlyName, section, addInId) Then
                         lineNumber = 18
                         m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookDisableOneModule & friendlyName)
                     End If
@@ -361,9 +361,9 @@ errHandler:
                     Dim cVolLeic As New CVolumeLicenses
 
                     LicensedAddins = cVolLeic.DecryptXMLFileGetLicensedAddins("YOUR_LICENSE_DECRYPTION_KEY", cfl.FolderName & cfl.FileName(fileContents))
+                    HasReadVolLicx = True
                 End If
 
-                HasReadVolLicx = True
             End If
 
             If LicensedAddins IsNot Nothing Then
@@ -493,8 +493,8 @@ errHandler:
                     Dim cVolLeic As New CVolumeLicenses
 
                     LicensedAddins = cVolLeic.DecryptXMLFileGetLicensedAddins("YOUR_LICENSE_DECRYPTION_KEY", licxList.FolderName & licxList.FileName(fileContents1))
+                    HasReadVolLicx = True
                 End If
-                HasReadVolLicx = True
             End If
 
             If LicensedAddins IsNot Nothing Then

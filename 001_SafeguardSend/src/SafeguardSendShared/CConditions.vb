@@ -697,7 +697,7 @@ ErrorHandler:
                 mySender = Nothing
             End If
             Globals.WriteToLog("CheckRecipients", "Final SMTPAddress: " & mailAddressSMTP, False)
-            emailFromDomain = Globals.FetchDomain(mailAddressSMTP)
+            emailFromDomain = Globals_Renamed.FetchDomain(mailAddressSMTP)
             Globals.WriteToLog("CheckRecipients", "Final FromDomain: " & emailFromDomain, False)
             senderAddressEntry = Nothing
             tmpRDOSession = Nothing
@@ -1187,7 +1187,7 @@ ErrorHandler:
 
         j = 4
         If ConditionWanted(ConditionEnum.SendingToMoreThanOneExternalDomain) Then
-            Dim domain As String = Globals.FetchDomain(emailSMTPAddress)
+            Dim domain As String = Globals_Renamed.FetchDomain(emailSMTPAddress)
 
             If Not CheckAllowedDomainsList(domain) Then
                 'This domain is not in the allowed domain list
@@ -1244,8 +1244,8 @@ ErrorHandler:
         Dim userAllowedDomain As String
         Dim firewallDomainExistsInList As Boolean = False
 
-        cleanSMTPAddress = Globals.StripQuotes(emailSMTPAddress)
-        emailToDomain = Globals.FetchDomain(cleanSMTPAddress)
+        cleanSMTPAddress = Globals_Renamed.StripQuotes(emailSMTPAddress)
+        emailToDomain = Globals_Renamed.FetchDomain(cleanSMTPAddress)
 
         '---------- 1. Match Domains
         If Me.ConditionWanted(ConditionEnum.DomainMatching) Then

@@ -153,7 +153,7 @@ LocalErr:
                 ' SaveSetting stores Booleans as "True" or "False" text, which CBool reads back. A
                 ' missing key counts as not wanted.
                 Dim bValue As Boolean = CBool(GetSetting(YSUtil_GetAppTitle(), "SafeguardSend", "Rule" & n & "Condition" & eCondIndex.ToString & "Wanted", False))
-                c.ConditionWanted(eCondIndex) = bValue
+                c.ConditionWanted(eCondIndex, bValue)
             Next
 
             Dim s As String
