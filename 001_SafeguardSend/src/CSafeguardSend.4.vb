@@ -266,7 +266,9 @@ L0:
             If Not (RuleViolationDetails Is Nothing) Then
                 If RuleViolationDetails.AttachmentsInViolation.Count <> 0 Then
                     violationSummary = "Attachments " & RuleViolationDetails.AttachmentsInViolation.Item(0).ToString & " " &
-                        "Text " & RuleViolationDetails.BodyText.Item(0).ToString & " "
+                        "Text " & If(RuleViolationDetails.BodyText.Count <> 0, RuleViolationDetails.BodyText.Item(0).ToString, "") & " "
+                    ' Mended: BodyText.Item(0) was read with no body text listed; every real attachment
+                    ' is listed on any violation, so a mail with an attachment failed here unreported.
                 End If
                 If RuleViolationDetails.BodyText.Count <> 0 And RuleViolationDetails.AttachmentsInViolation.Count = 0 Then
                     For i As Integer = 0 To RuleViolationDetails.BodyText.Count - 1
@@ -439,7 +441,9 @@ L0:
             Dim model As String = "Rule " & rule.RuleId & ": " & conditions.AsText
             ' A missing file leaves the text empty, so the scan sees one empty line and adds a new
             ' entry.
-            Dim linesOfFile() As String = tallyFileText.Split(vbCrLf)
+            ' Mended: Split(vbCrLf) passed the string as one Char under Strict Off and split on CR
+            ' only, leaving the LF at the start of each later line; the split is on CR LF now.
+            Dim linesOfFile() As String = tallyFileText.Split(New String() {vbCrLf}, StringSplitOptions.None)
             WriteToLog("IncrementTally", "Looking for """ + m_currentUserName + """, " + model, False)
             Dim lineNumber As Integer
             For lineNumber = linesOfFile.GetLowerBound(0) To linesOfFile.GetUpperBound(0)
@@ -486,7 +490,9 @@ L0:
             ' Field order is user, email, conditions, violations, declines. A new entry for a
             ' declined send is written with violations 1 and declines 1. An allowed send gets 1
             ' and 0.
-            foundRuleModelLine = """" & userName & "," & userEmail & "," & conditionsText & "," & violationsTotal & "," & declinesTotal & vbCrLf
+            ' Mended: a quote was put before the (already quoted) user name, one more on every
+            ' update, and a CR LF ended the line, so each in-place update added an empty line.
+            foundRuleModelLine = userName & "," & userEmail & "," & conditionsText & "," & violationsTotal & "," & declinesTotal
             WriteToLog("IncrementTally", "New totals: " + foundRuleModelLine, False)
 
             textLine = 12

@@ -451,7 +451,7 @@ ErrorHandler:
         End If
 
         'Write to log what attachments we are adding
-        If whatToDisplay.Contains("Attachments") Then
+        If whatToDisplay.Contains("AttachmentNames") Then
             If m_listOfAttachments IsNot Nothing Then
                 WriteToLog("frmBasicWarningPrompt.FillGrid", "Attachments.Count: " & m_listOfAttachments.Count, False)
 

@@ -581,12 +581,12 @@ HandleError:
         If (domainNotInList.Count > 0) Then
             Dim filterAttachmentWanted As Boolean = CBool(GetSetting(YSUtil_GetAppTitle, "SafeguardSend", "FilterAttachmentWanted", "False"))
             For index = 0 To domainNotInList.Count - 1
-                If (index > 0) Then
-                    listOfAttachmentsOnePerLine = listOfAttachmentsOnePerLine & vbCrLf
-                    listOfAttachmentsLA = listOfAttachmentsLA & "; "
-                End If
                 attachment = domainNotInList.Item(index)
                 If IsUnique(attachment, myUC) Then
+                    If (listOfAttachmentsLA <> "") Then
+                        listOfAttachmentsOnePerLine = listOfAttachmentsOnePerLine & vbCrLf
+                        listOfAttachmentsLA = listOfAttachmentsLA & "; "
+                    End If
                     listOfAttachmentsOnePerLine = listOfAttachmentsOnePerLine & attachment
                     listOfAttachmentsLA = listOfAttachmentsLA & attachment
                     ' With FilterAttachmentWanted, an attachment named exactly as
@@ -1375,7 +1375,7 @@ HandleError:
         numberOfAttachments = attachments.Count
         Globals_Renamed.WriteToLog("RemoveAttachment", "Checking " & CStr(numberOfAttachments) & " attachments", False)
         If (numberOfAttachments > 0) Then
-            For i = 1 To numberOfAttachments
+            For i = numberOfAttachments To 1 Step -1
                 ' An error reading a single attachment is shown, and the loop moves on to the next
                 ' index.
                 On Error Resume Next

@@ -1369,9 +1369,9 @@ ErrorHandler:
             Globals.WriteToLog("CheckForRecipientViolations", "and display name '" & emailDisplayName & "'", False)
 
             If m_notHavingDomains.StartsWith("RegExp:[") Then
-                FindRegularExpressionMatch(emailToDomain, m_notHavingDomains, ConditionEnum.HavingDomains, emailSMTPAddress)
-                FindRegularExpressionMatch(emailSMTPAddress, m_notHavingDomains, ConditionEnum.HavingDomains, emailSMTPAddress)
-                FindRegularExpressionMatch(emailDisplayName, m_notHavingDomains, ConditionEnum.HavingDomains, emailSMTPAddress)
+                FindRegularExpressionMatch(emailToDomain, m_notHavingDomains, ConditionEnum.NotHavingDomains, emailSMTPAddress)
+                FindRegularExpressionMatch(emailSMTPAddress, m_notHavingDomains, ConditionEnum.NotHavingDomains, emailSMTPAddress)
+                FindRegularExpressionMatch(emailDisplayName, m_notHavingDomains, ConditionEnum.NotHavingDomains, emailSMTPAddress)
             Else
                 Dim HavingDomainsObj As New CKeywords
                 HavingDomainsObj.KeywordListDelimiter = ";"
@@ -2291,6 +2291,26 @@ ErrorHandler:
 
         CheckSendingToNewRecipient = False
 
+        ' A recipient is new when no mail in Sent Items went to its address; each new address is
+        ' listed like the AnySend addresses.
+        Dim sentAddresses As New List(Of String)
+        Dim sentItems As Redemption.RDOItems = myRDOMail.Session.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderSentMail).Items
+        For i As Integer = 1 To sentItems.Count
+            Dim sentRecipients As Redemption.RDORecipients = sentItems.Item(i).Recipients
+            For k As Integer = 1 To sentRecipients.Count
+                sentAddresses.Add(sentRecipients.Item(k).SMTPAddress.ToLower)
+            Next k
+        Next i
+        Dim myRDORecipients As Redemption.RDORecipients = myRDOMail.Recipients
+        For i As Integer = 1 To myRDORecipients.Count
+            Dim address As String = myRDORecipients.Item(i).SMTPAddress
+            If Not sentAddresses.Contains(address.ToLower) Then
+                m_violatedConditions(ConditionEnum.SendingToNewRecipient) = True
+                m_violationDetails.HavingDomainsInViolation.Add(address)
+                Globals.WriteToLog("CheckSendingToNewRecipient", "Violation: new recipient " & address, False)
+            End If
+        Next i
+
         Return True
 
         Exit Function
@@ -2306,6 +2326,9 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         CheckUserDefinedPrompt = False
+
+        ' The rule's own prompt is wanted on every send, so the condition always holds.
+        m_violatedConditions(ConditionEnum.UserDefinedPrompt) = True
 
         Return True
 

@@ -9,7 +9,6 @@ Module Program
         Dim exePath As String = Reflection.Assembly.GetExecutingAssembly().Location
         Dim line As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & exePath & " started (stand-in installer: nothing is installed)"
         File.AppendAllText(Path.Combine(Path.GetDirectoryName(exePath), "StandInSetup.log"), line & Environment.NewLine)
-        Console.WriteLine(line)
     End Sub
 
 End Module
