@@ -1830,8 +1830,8 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Loads all saved rules, and for each rule that wants AttachmentContains, scans every
-    ''' attachment of the mail for that rule's phrase. A hit for any rule marks this instance's
+    ''' Loads all saved rules, and for each rule that wants AttachmentContains with this rule's
+    ''' phrase, scans every attachment of the mail for it. A hit marks this instance's
     ''' condition and records both the file name and the phrase. Attachments are taken straight from
     ''' Attachments, so hidden ones are scanned too.
     ''' </summary>
@@ -1871,7 +1871,7 @@ ErrorHandler:
 
                 Dim myConditions As CConditions = myRule.Conditions
 
-                If myConditions.ConditionWanted(ConditionEnum.AttachmentContains) Then
+                If myConditions.ConditionWanted(ConditionEnum.AttachmentContains) And myConditions.AttachmentContains = m_attachmentContains Then
 
 
                     j = 12
