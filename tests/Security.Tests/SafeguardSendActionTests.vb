@@ -20,7 +20,7 @@ Public Class SafeguardSendActionTests
     ''' <summary>Ann's mail to Carol, in the body format given, sent under the rule.</summary>
     Private Shared Function Run(ByVal rule As String, ByVal format As String, ByVal ParamArray answers As DialogResult()) As SendRun
         Return Send(rule & vbLf & "User: Ann Author <ann@example.com>" & vbLf & "To: carol@partner.org" & vbLf &
-            "Subject: Figures" & vbLf & "Format: " & format & vbLf & "Body: Hello", answers)
+            "Subject: Figures" & vbLf & "Format: " & format & vbLf & "Body: Hello", answers, AddressOf SafeguardSendPromptTests.MessageBoxNoIsNo)
     End Function
 
     <Theory>

@@ -10,7 +10,7 @@ Imports Form = System.Windows.Forms.Form
 ''' </summary>
 Public Class SafeguardSendPromptTests
 
-    Private Const Message As String = "Untick what must not go to bob@example.com; carol@partner.org."
+    Private Const Message As String = "Untick what must not go to bob@example.com; Carol@Partner.org."
     Private ReadOnly m_folder As String = NewFolder()
 
     Public Sub New()
@@ -27,7 +27,7 @@ Public Class SafeguardSendPromptTests
             "Rule1ActionDisplayWanted = True", "Rule1ActionDisplayStyleWanted = " & style, "Rule1ActionDisplayButtons = 4",
             "Rule1ActionDisplayPromptTitle = Check what leaves", "Rule1ActionDisplayPromptText = Untick what must not go to %EmailAddresses%."}
         Return String.Join(vbLf, rule.Concat(settings).Select(Function(s) "Setting: " & s)) & vbLf &
-            "User: Ann Author <ann@example.com>" & vbLf & "To: Bob Inside <bob@example.com>; carol@partner.org" & vbLf &
+            "User: Ann Author <ann@example.com>" & vbLf & "To: Bob Inside <bob@example.com>; Carol@Partner.org" & vbLf &
             "Subject: secret figures" & vbLf & "Format: plain" & vbLf & "Body: Hello" & vbLf &
             "Attach: " & m_folder & "figures.txt" & vbLf & "Attach: " & m_folder & "plan.txt"
     End Function
@@ -45,7 +45,7 @@ Public Class SafeguardSendPromptTests
     ''' <summary>The grid's rows as "Type Value".</summary>
     Private Shared Function Rows(ByVal f As Form) As String()
         Dim g As C1FlexGridBase = Grid(f)
-        Return Enumerable.Range(1, g.RowCount).Select(Function(r) g.GetData(r, 1) & " " & g.GetData(r, 2)).ToArray()
+        Return Enumerable.Range(1, g.RowCount).Select(Function(r) CStr(g.GetData(r, 1)) & " " & CStr(g.GetData(r, 2))).ToArray()
     End Function
 
     Private Shared ReadOnly AllRows As String() = {"Recipient bob@example.com", "Recipient carol@partner.org",
@@ -56,6 +56,14 @@ Public Class SafeguardSendPromptTests
         Dim click As MethodInfo = GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
         For Each r As Integer In rowNumbers
             click.Invoke(Grid(f), {New DataGridViewCellMouseEventArgs(0, r - 1, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
+        Next
+    End Sub
+
+    ''' <summary>Mono's message box gives its No button the DialogResult Cancel; setting it to No lets
+    ''' the answer Cancel press the Cancel button, as on Windows.</summary>
+    Friend Shared Sub MessageBoxNoIsNo(ByVal f As Form)
+        For Each b As Button In f.Controls.OfType(Of Button)().Where(Function(x) x.Text = "No")
+            b.DialogResult = DialogResult.No
         Next
     End Sub
 
@@ -70,7 +78,7 @@ Public Class SafeguardSendPromptTests
     <InlineData(DialogResult.No, False)>
     <InlineData(DialogResult.Cancel, False)>
     Public Sub Standard_MessageBoxYesSendsNoAndCancelStop(ByVal answer As DialogResult, ByVal sent As Boolean)
-        Dim run As SendRun = Send(Input("Standard", "Rule1ActionDisplayButtons = 3"), answer)
+        Dim run As SendRun = Send(Input("Standard", "Rule1ActionDisplayButtons = 3"), {answer}, AddressOf MessageBoxNoIsNo)
         Assert.Equal(Message, Assert.Single(run.Dialogs).Text)
         Assert.Equal(sent, run.WentAhead)
     End Sub
@@ -86,15 +94,16 @@ Public Class SafeguardSendPromptTests
         Assert.Equal(sent, run.WentAhead)
     End Sub
 
-    ''' <summary>Bob and plan.txt are ticked; Carol and figures.txt (the first attachment) are left
-    ''' unchecked and go only with DisplayStyleGridRemoveUnChecked, once the user says Yes.</summary>
+    ''' <summary>With UserAcknowledgeWanted the user ticks Bob and plan.txt; Carol (listed in lower case)
+    ''' and figures.txt (the first attachment) are left unchecked and go with DisplayStyleGridRemoveUnChecked
+    ''' once the user says Yes. Without it the Allowed boxes are hidden and nothing is removed.</summary>
     <Theory>
     <InlineData("True", DialogResult.Yes, True, "bob@example.com, plan.txt")>
-    <InlineData("False", DialogResult.Yes, True, "bob@example.com, carol@partner.org, figures.txt, plan.txt")>
-    <InlineData("True", DialogResult.No, False, "bob@example.com, carol@partner.org, figures.txt, plan.txt")>
-    Public Sub Grid_ListsTheViolationAndRemovesWhatIsLeftUnchecked(ByVal removeUnchecked As String, ByVal answer As DialogResult, ByVal sent As Boolean, ByVal left As String)
+    <InlineData("False", DialogResult.Yes, True, "bob@example.com, Carol@Partner.org, figures.txt, plan.txt")>
+    <InlineData("True", DialogResult.No, False, "bob@example.com, Carol@Partner.org, figures.txt, plan.txt")>
+    Public Sub Grid_ListsTheViolationAndRemovesWhatIsLeftUnchecked(ByVal acknowledge As String, ByVal answer As DialogResult, ByVal sent As Boolean, ByVal left As String)
         Dim shown As String() = Nothing
-        Dim run As SendRun = Send(Input("Grid", "UserAcknowledgeWanted = True", "DisplayStyleGridRemoveUnChecked = " & removeUnchecked),
+        Dim run As SendRun = Send(Input("Grid", "UserAcknowledgeWanted = " & acknowledge, "DisplayStyleGridRemoveUnChecked = " & acknowledge),
             {answer}, Sub(f)
                            shown = Rows(f)
                            Tick(f, 1, 6)
@@ -158,26 +167,29 @@ Public Class SafeguardSendPromptTests
             "Rule1ConditionNumberOfRecipients = 2", "DateFormat = yyyy-MM-dd", "TimeFormat = HH:mm",
             "Rule1ActionDisplayPromptText = %EmailAddresses% | %AttachmentNames% | %Keywords% | %NumberOfRecipients% | %Date% %Time%"), DialogResult.Yes)
         Dim text As String = Assert.Single(run.Dialogs).Text
-        Assert.StartsWith("bob@example.com; carol@partner.org | figures.txt; plan.txt | secret; figures | 2 | ", text)
+        Assert.StartsWith("bob@example.com; Carol@Partner.org | figures.txt; plan.txt | secret; figures | 2 | ", text)
         Assert.Contains(text.Substring(text.Length - 16), {before, Format(Now, "yyyy-MM-dd HH:mm")})
     End Sub
 
-    ''' <summary>The progress form's own Load logs its start: it opens during the check and is closed
-    ''' before the prompt shows.</summary>
+    ''' <summary>Rule 1 scans the attachments for "Q3". The progress form's own Load logs its start:
+    ''' it opens before the scan and is closed before the prompt, which names each attachment once.</summary>
     <Fact>
     Public Sub ShowPleaseWait_ShowsTheProgressFormDuringTheCheck()
         Dim log As String = m_folder & "log.txt"
         Try
             Dim stillOpen As Boolean = True
-            Dim run As SendRun = Send(Input("Standard", "ShowPleaseWait = True", "ElnetoSoftware/LoggingWanted = True", "ElnetoSoftware/LogFilePathName = " & log),
+            Dim run As SendRun = Send(Input("Standard", "ShowPleaseWait = True", "Rule1ConditionAnySendWanted = False", "Rule1ConditionSubjectContainsWanted = False",
+                "Rule1ConditionAttachmentContainsWanted = True", "Rule1ConditionAttachmentContains = Q3", "Rule1ActionDisplayPromptText = %AttachmentNames%",
+                "ElnetoSoftware/LoggingWanted = True", "ElnetoSoftware/LogFilePathName = " & log),
                 {DialogResult.Yes}, Sub(f) stillOpen = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Any(Function(o) o.Name = "frmPleaseWait"))
+            Assert.Equal("figures.txt; plan.txt", Assert.Single(run.Dialogs).Text)
             Assert.True(run.WentAhead)
             Assert.False(stillOpen)
             Dim lines As List(Of String) = File.ReadAllLines(log).ToList()
-            Dim shown As Integer = lines.FindIndex(Function(l) l.Contains("SafeguardSend.frmPleaseWait.Load: Starting wait"))
-            Dim closed As Integer = lines.FindIndex(Function(l) l.Contains("ViolatedConditions: Cleaning frmPleaseWait"))
-            Dim prompt As Integer = lines.FindIndex(Function(l) l.Contains("CActions.DisplayPrompt: Display message"))
-            Assert.True(0 <= shown AndAlso shown < closed AndAlso closed < prompt, String.Join(vbLf, lines))
+            Dim steps As Integer() = {"SafeguardSend.frmPleaseWait.Load: Starting wait", "CScanManager.ScanAttachment: figures.txt",
+                "ViolatedConditions: Cleaning frmPleaseWait", "CActions.DisplayPrompt: Display message"}.
+                Select(Function(t) lines.FindIndex(Function(l) l.Contains(t))).ToArray()
+            Assert.True(steps(0) >= 0 AndAlso steps.SequenceEqual(steps.OrderBy(Function(i) i)), String.Join(vbLf, lines))
         Finally
             DeleteSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "ElnetoSoftware", "LoggingWanted")
             DeleteSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "ElnetoSoftware", "LogFilePathName")

@@ -90,7 +90,7 @@ Public Module SafeguardSendTestHelper
     ''' <summary>
     ''' Runs the example program on input (its "Key: value" lines; file paths absolute). Each modal
     ''' dialog that opens is recorded, handed to onDialog (when given) and answered with the next of
-    ''' answers (Cancel once they run out): the button whose DialogResult or text is that answer is
+    ''' answers (Cancel once they run out): the button whose text, else whose DialogResult, is that answer is
     ''' clicked, else the form's DialogResult is set. A dialog still open 10 s after its answer is closed.
     ''' </summary>
     Public Function Send(ByVal input As String, ByVal answers As DialogResult(), ByVal onDialog As Action(Of Form)) As SendRun
@@ -117,9 +117,19 @@ Public Module SafeguardSendTestHelper
                 top.BeginInvoke(New System.Action(Sub() Answer(top, reply)))
             End Sub
         timer.Start()
+        ' Watchdog off the UI thread: after 60 s every dialog still open is closed, so no test hangs.
+        Dim started As Date = Now
+        Dim watchdog As New Threading.Timer(
+            Sub()
+                If (Now - started).TotalSeconds < 60 Then Return
+                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                    f.BeginInvoke(New System.Action(AddressOf f.Close))
+                Next
+            End Sub, Nothing, 5000, 5000)
         Try
             run.Result = Host.Run(Host.ParseInput(input))
         Finally
+            watchdog.Dispose()
             timer.Stop()
             timer.Dispose()
         End Try
@@ -128,8 +138,8 @@ Public Module SafeguardSendTestHelper
 
     Private Sub Answer(ByVal f As Form, ByVal wanted As DialogResult)
         Dim buttons As List(Of Button) = AllControls(f).OfType(Of Button)().Where(Function(b) b.Visible).ToList()
-        Dim button As Button = buttons.FirstOrDefault(Function(b) b.DialogResult = wanted)
-        If button Is Nothing Then button = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = wanted.ToString())
+        Dim button As Button = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = wanted.ToString())
+        If button Is Nothing Then button = buttons.FirstOrDefault(Function(b) b.DialogResult = wanted)
         If button IsNot Nothing Then
             button.PerformClick()
         Else

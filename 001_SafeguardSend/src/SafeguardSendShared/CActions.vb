@@ -1126,16 +1126,16 @@ HandleError:
         RemoveUncheckedItems = emailAddressesInViolationAsAList
         'remove the unchecked emailAddressesInViolationAsAList
         If (UncheckInViolationAsAList.Count <> 0) Then
-            emailAddresses = GetListOfNonDLEmailAddress(olItem)
+            emailAddresses = New Collection(Of String)(GetListOfNonDLEmailAddress(olItem).Select(Function(a) a.ToLower).ToList())
             For Each emailAddress As String In emailAddresses
-                ' Contains compares exactly and is case-sensitive.
+                ' The grid lists addresses in lower case, so they are matched in lower case.
                 If UncheckInViolationAsAList.Contains(emailAddress) Then
                     Dim olRecipients As Outlook.Recipients = olItem.Recipients
                     ' The loop runs backwards so that deleting a recipient does not shift the ones
                     ' still to visit. Every recipient with the address is removed.
                     For i As Int32 = olRecipients.Count To 1 Step -1
                         Dim olRecipient As Outlook.Recipient = olRecipients(i)
-                        If olRecipient.Address = emailAddress Then
+                        If olRecipient.Address.ToLower = emailAddress Then
                             olRecipients(i).Delete()
                             emailAddressesInViolationAsAList.Remove(emailAddress)
                             UncheckInViolationAsAList.Remove(emailAddress)
