@@ -113,29 +113,10 @@ Public Class SafeguardSendAttachmentTests
     ''' <summary>Sends plan.txt, notes.txt and logo.png marked hidden (an inline picture) under a
     ''' HasNumberOfAttachments rule; a dialog fails the test.</summary>
     Private Function SentWithHiddenPicture(ByVal matchType As Integer, ByVal count As Integer) As Boolean
-        Dim lines As HostInput = Host.ParseInput(Input(StopRule("HasNumberOfAttachments", "HasAttachmentMatchType = " & matchType,
-            "HasNumberOfAttachmentsCount = " & count), "plan.txt", "notes.txt", "logo.png"))
-        Host.SaveSettings(lines)
-        Dim app As Microsoft.Office.Interop.Outlook.Application = Host.CreateOutlook(lines)
-        Dim dialogs As Integer = 0
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                       dialogs += 1
-                                       f.Close()
-                                   Next
-                               End Sub
-        timer.Start()
-        Dim m As ElnetoInterfaceEngine.IModuleAPI = Host.StartModule(app)
-        Try
-            Dim mail As MailItem = Host.BuildMail(app, lines)
-            mail.Attachments(3).PropertyAccessor.SetProperty("http://schemas.microsoft.com/mapi/proptag/0x7FFE000B", True)
-            Return Host.SendMail(mail)
-        Finally
-            m.Shutdown()
-            timer.Dispose()
-            Assert.Equal(0, dialogs)
-        End Try
+        Dim text As String = Input(StopRule("HasNumberOfAttachments", "HasAttachmentMatchType = " & matchType,
+            "HasNumberOfAttachmentsCount = " & count), "plan.txt", "notes.txt", "logo.png")
+        Return SendEach(text, Nothing,
+            Sub(mail) mail.Attachments(3).PropertyAccessor.SetProperty("http://schemas.microsoft.com/mapi/proptag/0x7FFE000B", True), text)(0)
     End Function
 
     <Fact>

@@ -136,6 +136,35 @@ Public Module SafeguardSendTestHelper
         Return run
     End Function
 
+    ''' <summary>Sends each mail in turn in one Outlook, made ready by setup, with the module started
+    ''' on the rule; prepare may change each mail before it is sent. A dialog fails the test.</summary>
+    Public Function SendEach(ByVal rule As String, ByVal setup As Action(Of Microsoft.Office.Interop.Outlook.Application), ByVal prepare As Action(Of MailItem), ByVal ParamArray mails As String()) As Boolean()
+        Host.SaveSettings(Host.ParseInput(rule))
+        Dim app As Microsoft.Office.Interop.Outlook.Application = Host.CreateOutlook(Host.ParseInput(""))
+        If setup IsNot Nothing Then setup(app)
+        Dim dialogs As Integer = 0
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                       dialogs += 1
+                                       f.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Dim m As ElnetoInterfaceEngine.IModuleAPI = Host.StartModule(app)
+        Try
+            Return mails.Select(Function(text)
+                                    Dim mail As MailItem = Host.BuildMail(app, Host.ParseInput(text.Replace("|", vbLf)))
+                                    If prepare IsNot Nothing Then prepare(mail)
+                                    Return Host.SendMail(mail)
+                                End Function).ToArray()
+        Finally
+            m.Shutdown()
+            timer.Dispose()
+            Assert.Equal(0, dialogs)
+        End Try
+    End Function
+
     Private Sub Answer(ByVal f As Form, ByVal wanted As DialogResult)
         Dim buttons As List(Of Button) = AllControls(f).OfType(Of Button)().Where(Function(b) b.Visible).ToList()
         Dim button As Button = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = wanted.ToString())
