@@ -396,8 +396,9 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Function Resolve() As Boolean
             If m_entry Is Nothing Then
-                m_entry = m_session.FindEntry(m_text)
-                If m_entry Is Nothing AndAlso m_text.Contains("@") AndAlso Not m_text.Contains(" ") Then m_entry = m_session.OneOffEntry(m_text)
+                Dim text As String = m_text.Trim()
+                m_entry = m_session.FindEntry(text)
+                If m_entry Is Nothing AndAlso text.Contains("@") AndAlso Not text.Contains(" ") Then m_entry = m_session.OneOffEntry(text)
             End If
             Return m_entry IsNot Nothing
         End Function
