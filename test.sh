@@ -7,7 +7,7 @@ export MONO_IOMAP=all
 dotnet build Security.slnx -nologo -v q -clp:ErrorsOnly || exit 1
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 out=$(mktemp)
-run=(mono "$runner" tests/Security.Tests/bin/Debug/net48/Security.Tests.dll -parallel none -noshadow "$@")
+run=(mono "$runner" tests/Security.Tests/bin/Debug/net48/Security.Tests.dll -parallel none -noshadow -noappdomain "$@")
 if [ -z "${DISPLAY:-}" ]; then run=(xvfb-run -a "${run[@]}"); fi
 timeout 1500 "${run[@]}" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}

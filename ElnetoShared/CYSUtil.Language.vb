@@ -11,7 +11,7 @@ Namespace ElnetoShared
         ''' </summary>
         Public Shared Sub YSUtil_LoadLanguageStrings(ByRef langStrings As Dictionary(Of String, String), ByVal name As String)
             If langStrings Is Nothing Then langStrings = New Dictionary(Of String, String)
-            Dim fileName As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name & ".lang")
+            Dim fileName As String = Path.Combine(Path.GetDirectoryName(GetType(CYSUtil).Assembly.Location), name & ".lang")
             If Not File.Exists(fileName) Then
                 Dim logger As New CLog
                 logger.SaveMessage(m_productName, "YSUtil_LoadLanguageStrings", "No language strings: " & fileName, False)

@@ -119,17 +119,22 @@ Public Module SafeguardSendTestHelper
         timer.Start()
         ' Watchdog off the UI thread: after 60 s every dialog still open is closed, so no test hangs.
         Dim started As Date = Now
-        Dim watchdog As New Threading.Timer(
+        Dim done As New Threading.ManualResetEvent(False)
+        Dim watchdog As New Threading.Thread(
             Sub()
-                If (Now - started).TotalSeconds < 60 Then Return
-                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                    f.BeginInvoke(New System.Action(AddressOf f.Close))
-                Next
-            End Sub, Nothing, 5000, 5000)
+                Do Until done.WaitOne(5000)
+                    If (Now - started).TotalSeconds < 60 Then Continue Do
+                    For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                        f.BeginInvoke(New System.Action(AddressOf f.Close))
+                    Next
+                Loop
+            End Sub) With {.IsBackground = True}
+        watchdog.Start()
         Try
             run.Result = Host.Run(Host.ParseInput(input))
         Finally
-            watchdog.Dispose()
+            done.Set()
+            watchdog.Join()
             timer.Stop()
             timer.Dispose()
         End Try
