@@ -5,9 +5,13 @@ set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Security.slnx -nologo -v q -clp:ErrorsOnly || exit 1
-runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# The runner is started from the tests' folder: the module reads the files shipped beside it (Images\,
+# the HTML template) from the entry program's folder (My.Application.Info.DirectoryPath), as in the host.
+bin=tests/Security.Tests/bin/Debug/net48
+cp "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/"xunit.{console.exe,console.exe.config,runner.*.dll} "$bin/" || exit 1
+runner="$bin/xunit.console.exe"
 out=$(mktemp)
-run=(mono "$runner" tests/Security.Tests/bin/Debug/net48/Security.Tests.dll -parallel none -noshadow -noappdomain "$@")
+run=(mono "$runner" "$bin/Security.Tests.dll" -parallel none -noshadow -noappdomain "$@")
 if [ -z "${DISPLAY:-}" ]; then run=(xvfb-run -a "${run[@]}"); fi
 timeout 1500 "${run[@]}" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}

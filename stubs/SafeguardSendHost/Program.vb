@@ -26,10 +26,11 @@
 '   Body: text                   * one line of the body (repeat the key for more lines)
 '   Attach: file                 * a file attached to the mail
 '   Class: message class           (default IPM.Note)
+'   Button: caption              * a button that another add-in puts on every mail window's ribbon
 '
 ' Output: "Send: went ahead" or "Send: stopped", then the mail: From, Subject, Class, one line per
 ' recipient with its type, the body format and body (in its own form: text, HTML or RTF), and one
-' line per attachment.
+' line per attachment, then "Pressed: caption" for each ribbon button the module pressed.
 Imports System.IO
 Imports System.Text
 Imports ElnetoInterfaceEngine
@@ -125,13 +126,14 @@ Namespace SafeguardSendHost
             Next
         End Sub
 
-        ''' <summary>Outlook with the profile's user, the address book's distribution lists and the
-        ''' public folder holding the settings item.</summary>
+        ''' <summary>Outlook with the profile's user, the ribbon buttons of other add-ins, the address
+        ''' book's distribution lists and the public folder holding the settings item.</summary>
         Public Function CreateOutlook(ByVal input As HostInput) As Application
             Dim app As New Application()
             Dim name As String = "", address As String = ""
             SplitAddress(input.Value("User", "Host User <host.user@example.com>"), name, address)
             app.Session.SetCurrentUser(name, address)
+            app.RibbonButtons.AddRange(input.Values("Button"))
 
             For Each key As String In {"DL", "PrivateDL"}
                 For Each dl As String In input.Values(key)
@@ -253,6 +255,9 @@ Namespace SafeguardSendHost
             End Select
             For i As Integer = 1 To mail.Attachments.Count
                 s.AppendLine("Attachment: " & mail.Attachments(i).DisplayName & " (" & mail.Attachments(i).Size & " bytes)")
+            Next
+            For Each caption As String In mail.GetInspector.ExecutedButtons
+                s.AppendLine("Pressed: " & caption)
             Next
             Return s.ToString()
         End Function

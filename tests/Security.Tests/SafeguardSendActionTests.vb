@@ -70,24 +70,17 @@ Public Class SafeguardSendActionTests
         Assert.False(r.Mail.Sent)
     End Sub
 
-    ''' <summary>The mail's window (the active inspector) has two add-in buttons on its ribbon; only
-    ''' the one named by ActionShareFileButtonText is pressed.</summary>
-    <Fact>
-    Public Sub ShareFile_PressesTheNamedRibbonButton()
-        Dim input As HostInput = Host.ParseInput(Rule("Rule1ActionShareFileWanted = True", "Rule1ActionShareFileButtonText = Share with ShareFile") & vbLf &
-            "User: Ann Author <ann@example.com>" & vbLf & "To: carol@partner.org" & vbLf & "Subject: Figures")
-        Host.SaveSettings(input)
-        Dim app As Application = Host.CreateOutlook(input)
-        app.RibbonButtons.AddRange({"Encrypt", "Share with ShareFile"})
-        Dim m As ElnetoInterfaceEngine.IModuleAPI = Host.StartModule(app)
-        Try
-            Dim mail As MailItem = Host.BuildMail(app, input)
-            Dim window As Inspector = mail.GetInspector
-            Assert.True(Host.SendMail(mail))
-            Assert.Equal({"Share with ShareFile"}, window.ExecutedButtons)
-        Finally
-            m.Shutdown()
-        End Try
+    ''' <summary>The mail's window has two add-in buttons on its ribbon; only the one named by
+    ''' ActionShareFileButtonText is pressed, and a caption that no button has presses nothing.</summary>
+    <Theory>
+    <InlineData("Share with ShareFile", "Pressed: Share with ShareFile")>
+    <InlineData("Send Securely", Nothing)>
+    Public Sub ShareFile_PressesTheNamedRibbonButton(ByVal caption As String, ByVal pressed As String)
+        Dim r As SendRun = Run(Rule("Rule1ActionShareFileWanted = True", "Rule1ActionShareFileButtonText = " & caption) & vbLf &
+            "Button: Encrypt" & vbLf & "Button: Share with ShareFile", "plain")
+        Assert.Empty(r.Dialogs)
+        Assert.True(r.WentAhead)
+        Assert.Equal(pressed, r.Result.ToString().Split({vbCrLf, vbLf}, StringSplitOptions.None).SingleOrDefault(Function(l) l.StartsWith("Pressed:")))
     End Sub
 
     ''' <summary>AlwaysSendWanted sends a mail the rule stopped or the user declined, unless the user

@@ -122,7 +122,8 @@ Public Class SafeguardSendPromptTests
     <InlineData(DialogResult.No, False)>
     Public Sub Basic_ListsWhatWhatToDisplayNamesAndItsButtonDecides(ByVal answer As DialogResult, ByVal sent As Boolean)
         Dim shown As String() = Nothing
-        Dim run As SendRun = Send(Input("Basic", "WhatToDisplay = %EmailAddressesOnePerLine% %KeywordsOnePerLine% %AttachmentNamesOnePerLine%"),
+        Dim run As SendRun = Send(Input("Basic", "WhatToDisplay = %EmailAddressesOnePerLine% %KeywordsOnePerLine% %AttachmentNamesOnePerLine%",
+            "IconCustomizationWanted = True"),
             {answer}, Sub(f) shown = Rows(f))
         Dim d As SeenDialog = Assert.Single(run.Dialogs)
         Assert.Equal("frmBasicWarningPrompt", d.FormType)
@@ -138,7 +139,7 @@ Public Class SafeguardSendPromptTests
     Public Sub Html_WritesThePageFromItsTemplateAndItsButtonDecides(ByVal answer As DialogResult, ByVal sent As Boolean)
         Dim template As String = Path.Combine(Path.GetDirectoryName(GetType(SafeguardSend.CSafeguardSend).Assembly.Location), "WarningContents-SafeguardSend.html")
         Dim run As SendRun = Send(Input("HTML", "Rule1ActionDisplayHTMLPromptFile = " & template, "EditorContentsLocation = " & m_folder & "page.html",
-            "WhatToDisplay = <p>To: %EmailAddresses%</p><p>Keywords: %Keywords%</p><p>Files: %AttachmentNames%</p>"), answer)
+            "WhatToDisplay = <p>To: %EmailAddresses%</p><p>Keywords: %Keywords%</p><p>Files: %AttachmentNames%</p>", "IconCustomizationWanted = True"), answer)
         Assert.Equal("frmHTMLWarningPrompt", Assert.Single(run.Dialogs).FormType)
         Assert.Equal(sent, run.WentAhead)
         Dim page As String = File.ReadAllText(m_folder & "page.html")
@@ -147,6 +148,8 @@ Public Class SafeguardSendPromptTests
         Assert.Contains("secret; figures</p>", page)
         Assert.Contains("figures.txt; plan.txt</p>", page)
         Assert.DoesNotContain("%", page)
+        Dim image As String = Text.RegularExpressions.Regex.Match(page, "<img src=""file://([^""]+)""").Groups(1).Value
+        Assert.True(File.Exists(image.Replace("\", "/")), image)
     End Sub
 
     <Theory>
