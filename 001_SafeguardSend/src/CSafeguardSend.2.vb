@@ -34,6 +34,7 @@ Partial Public Class CSafeguardSend
 
 L0:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.LoadFromFile")
+        If loReader IsNot Nothing Then loReader.Dispose()
         Exit Function
 
     End Function
@@ -125,6 +126,7 @@ L0:
 
 L0:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.FetchSettingsFromNetworkLocation")
+        If reader IsNot Nothing Then reader.Close()
         Exit Function
 
     End Function

@@ -230,6 +230,14 @@ Partial Public Class CSafeguardSend
             PromptForAnySendWanted = xmlNodes.Item(0).InnerText
             xmlNodes = Nothing
 
+            ' This message is optional: when it is missing, the any-send prompt text stays empty.
+            nStep = 61
+            xmlNodes = xmlDoc.GetElementsByTagName("MessageForAnySend")
+            If Not xmlNodes Is Nothing AndAlso xmlNodes.Count > 0 Then
+                MessageForAnySend = xmlNodes.Item(0).InnerText
+            End If
+            xmlNodes = Nothing
+
             HTMLWarningPrompt = ""
             ' User is compared with two exact strings, and HTMLWarningPrompt is read only for
             ' those values. InnerXml keeps the child markup, unlike the InnerText used elsewhere.

@@ -159,6 +159,13 @@ L0:
         ' directly.
         SaveSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", "LogFilePathName", newFolderLocation & "ElnetoSoftwareLog.txt")
         Dim i As Integer
+
+        line = 3
+        ' The new folder is made first, so that the log can be copied into it.
+        If Not Directory.Exists(newFolderLocation) Then
+            Directory.CreateDirectory(newFolderLocation)
+        End If
+
         line = 4
 
         If Directory.Exists(currentFolderLocation) Then
@@ -181,12 +188,6 @@ L0:
             line = 14
             ' The recursive delete also removes any subfolders of the old location.
             Directory.Delete(currentFolderLocation, True)
-        End If
-
-        line = 3
-
-        If Not Directory.Exists(newFolderLocation) Then
-            Directory.CreateDirectory(newFolderLocation)
         End If
 
         Exit Sub
@@ -265,39 +266,38 @@ L0:
 
             If Not (RuleViolationDetails Is Nothing) Then
                 If RuleViolationDetails.AttachmentsInViolation.Count <> 0 Then
+                    ' Every real attachment is listed on any violation, which need not list body text.
                     violationSummary = "Attachments " & RuleViolationDetails.AttachmentsInViolation.Item(0).ToString & " " &
                         "Text " & If(RuleViolationDetails.BodyText.Count <> 0, RuleViolationDetails.BodyText.Item(0).ToString, "") & " "
-                    ' Mended: BodyText.Item(0) was read with no body text listed; every real attachment
-                    ' is listed on any violation, so a mail with an attachment failed here unreported.
                 End If
                 If RuleViolationDetails.BodyText.Count <> 0 And RuleViolationDetails.AttachmentsInViolation.Count = 0 Then
                     For i As Integer = 0 To RuleViolationDetails.BodyText.Count - 1
-                        violationSummary = "Body Text " & RuleViolationDetails.BodyText.Item(i).ToString & " "
+                        violationSummary &= "Body Text " & RuleViolationDetails.BodyText.Item(i).ToString & " "
                     Next
                 End If
                 If RuleViolationDetails.HavingDomainsInViolation.Count <> 0 Then
                     For i As Integer = 0 To RuleViolationDetails.HavingDomainsInViolation.Count - 1
-                        violationSummary = "Domains Violation " & RuleViolationDetails.HavingDomainsInViolation.Item(i).ToString & " "
+                        violationSummary &= "Domains Violation " & RuleViolationDetails.HavingDomainsInViolation.Item(i).ToString & " "
                     Next
                 End If
                 If RuleViolationDetails.NotHavingDomainsInViolation.Count <> 0 Then
                     For i As Integer = 0 To RuleViolationDetails.NotHavingDomainsInViolation.Count - 1
-                        violationSummary = "Domains Not Violation " & RuleViolationDetails.NotHavingDomainsInViolation.Item(i).ToString & " "
+                        violationSummary &= "Domains Not Violation " & RuleViolationDetails.NotHavingDomainsInViolation.Item(i).ToString & " "
                     Next
                 End If
                 If RuleViolationDetails.SendingToDistributionListsInViolation.Count <> 0 Then
                     For i As Integer = 0 To RuleViolationDetails.SendingToDistributionListsInViolation.Count - 1
-                        violationSummary = "Distribution Lists Violation " & RuleViolationDetails.SendingToDistributionListsInViolation.Item(i).ToString & " "
+                        violationSummary &= "Distribution Lists Violation " & RuleViolationDetails.SendingToDistributionListsInViolation.Item(i).ToString & " "
                     Next
                 End If
                 If RuleViolationDetails.SendingToOffendingDomains.Count <> 0 Then
                     For i As Integer = 0 To RuleViolationDetails.SendingToOffendingDomains.Count - 1
-                        violationSummary = "To Offending Domains " & RuleViolationDetails.SendingToOffendingDomains.Item(i).ToString & " "
+                        violationSummary &= "To Offending Domains " & RuleViolationDetails.SendingToOffendingDomains.Item(i).ToString & " "
                     Next
                 End If
                 If RuleViolationDetails.SubjectText.Count <> 0 Then
                     For i As Integer = 0 To RuleViolationDetails.SubjectText.Count - 1
-                        violationSummary = "Subject Text " & RuleViolationDetails.SubjectText.Item(i).ToString & " "
+                        violationSummary &= "Subject Text " & RuleViolationDetails.SubjectText.Item(i).ToString & " "
                     Next
                 End If
             End If
@@ -376,23 +376,25 @@ L0:
         Dim reportingFileAccess As New System.Threading.Mutex(False, "D432EAFA-2C3C-4DDE-8807-DEBDFB152E3E")
         reportingFileAccess.WaitOne()
 
-        If My.Computer.FileSystem.FileExists(LogPath) Then
-            reportingFileWriter = New StreamWriter(LogPath, True)
-        Else
-            reportingFileWriter = New StreamWriter(LogPath, False)
-        End If
+        Try
+            If My.Computer.FileSystem.FileExists(LogPath) Then
+                reportingFileWriter = New StreamWriter(LogPath, True)
+            Else
+                reportingFileWriter = New StreamWriter(LogPath, False)
+            End If
 
-        reportingFileWriter.WriteLine(outputString)
-        reportingFileWriter.Flush()
-        reportingFileWriter.Close()
-        reportingFileWriter.Dispose()
-        reportingFileWriter = Nothing
-
-        ' The mutex is released only after the writer is closed, so the next holder appends after
-        ' a complete line.
-        reportingFileAccess.ReleaseMutex()
-        reportingFileAccess.Dispose()
-        reportingFileAccess = Nothing
+            reportingFileWriter.WriteLine(outputString)
+            reportingFileWriter.Flush()
+            reportingFileWriter.Close()
+            reportingFileWriter.Dispose()
+            reportingFileWriter = Nothing
+        Finally
+            ' The mutex is released only after the writer is closed, so the next holder appends
+            ' after a complete line. It is released too when the log can't be written.
+            reportingFileAccess.ReleaseMutex()
+            reportingFileAccess.Dispose()
+            reportingFileAccess = Nothing
+        End Try
 
         Exit Sub
 
@@ -441,17 +443,16 @@ L0:
             Dim model As String = "Rule " & rule.RuleId & ": " & conditions.AsText
             ' A missing file leaves the text empty, so the scan sees one empty line and adds a new
             ' entry.
-            ' Mended: Split(vbCrLf) passed the string as one Char under Strict Off and split on CR
-            ' only, leaving the LF at the start of each later line; the split is on CR LF now.
+            ' The split is on the whole CR LF pair, so no line keeps a stray LF.
             Dim linesOfFile() As String = tallyFileText.Split(New String() {vbCrLf}, StringSplitOptions.None)
             WriteToLog("IncrementTally", "Looking for """ + m_currentUserName + """, " + model, False)
             Dim lineNumber As Integer
             For lineNumber = linesOfFile.GetLowerBound(0) To linesOfFile.GetUpperBound(0)
                 foundRuleModelLine = linesOfFile(lineNumber)
                 WriteToLog("IncrementTally", "Checking " + foundRuleModelLine, False)
-                ' A line matches when it contains both the user name and the rule model as
-                ' substrings. The first matching line wins.
-                If foundRuleModelLine.Contains(m_currentUserName) And foundRuleModelLine.Contains(model) Then
+                ' A line matches when it starts with the quoted user name and contains the rule
+                ' model. The first matching line wins.
+                If foundRuleModelLine.StartsWith("""" & m_currentUserName & """,") And foundRuleModelLine.Contains(model) Then
                     WriteToLog("IncrementTally", "Found " + foundRuleModelLine, False)
                     uniqueLineFound = True
                     Exit For
@@ -490,8 +491,8 @@ L0:
             ' Field order is user, email, conditions, violations, declines. A new entry for a
             ' declined send is written with violations 1 and declines 1. An allowed send gets 1
             ' and 0.
-            ' Mended: a quote was put before the (already quoted) user name, one more on every
-            ' update, and a CR LF ended the line, so each in-place update added an empty line.
+            ' The user name and email are already quoted, and the line carries no line break of
+            ' its own.
             foundRuleModelLine = userName & "," & userEmail & "," & conditionsText & "," & violationsTotal & "," & declinesTotal
             WriteToLog("IncrementTally", "New totals: " + foundRuleModelLine, False)
 

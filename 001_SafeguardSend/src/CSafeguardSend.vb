@@ -263,7 +263,10 @@ eh:
                 ' Going through Select Case for MC reasons not required, so punt out
             Else
                 pa = olEmail.PropertyAccessor
+                ' A mail with no security flags set is neither signed nor encrypted: flag stays 0.
+                On Error Resume Next
                 flag = pa.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x6E010003")
+                On Error GoTo eh
                 ' 1 = encrypted, 2 = signed, 0 = neither
 
                 WriteToLog("IsItSigned", "Original flag value is: " & flag, False)

@@ -186,6 +186,8 @@ Public Class frmBasicWarningPrompt
         ' No is the baseline answer. Closing with the title-bar button or Esc leaves it unchanged,
         ' and cmdOkOnly sets no response here, so both also return No.
         m_response = MsgBoxResult.No
+        ' The buttons Load shows follow the style asked for.
+        m_displayButtons = Values
 
         Me.Text = friendlyName
         Me.TopLevel = True
@@ -254,7 +256,7 @@ AHError:
             ' FromHtml takes "#RRGGBB" or a colour name. An unparsable value raises an error,
             ' which skips the rest of Load, including filling the grid.
             buttonBackColor = System.Drawing.ColorTranslator.FromHtml(buttonBackColorString)
-            buttonForeColorString = GetSetting(YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#333333")
+            buttonForeColorString = GetSetting(YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#FFFFFF")
             buttonForeColor = System.Drawing.ColorTranslator.FromHtml(buttonForeColorString)
 
             'Change them
@@ -460,6 +462,9 @@ ErrorHandler:
                 Next i
             End If
         End If
+
+        ' With no data row there is nothing to tick, so Yes stays enabled.
+        If grdExternalRecipients.Rows <= 1 Then cmdYes.Enabled = True
 
     End Sub
 

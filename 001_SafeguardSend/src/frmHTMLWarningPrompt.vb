@@ -171,6 +171,8 @@ Public Class frmHTMLWarningPrompt
         ' Ask returns m_response, not the ShowDialog result. Any close other than cmdYes,
         ' including the window close box and Esc on the cancel button, therefore yields No.
         m_response = MsgBoxResult.No
+        ' The buttons Load shows follow the style asked for.
+        m_displayButtons = values
 
         ' Load runs inside ShowDialog and sets the caption from the WindowCaption setting, which
         ' replaces this text.
@@ -232,7 +234,7 @@ CatchError:
             colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColor", "#333333"), String)
             backColor = Drawing.ColorTranslator.FromHtml(colorText1)
 
-            colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#333333"), String)
+            colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#FFFFFF"), String)
             foreColor = Drawing.ColorTranslator.FromHtml(colorText1)
 
             ' Change appearance of buttons
@@ -1157,8 +1159,10 @@ catchError:
 
         ' Runs after the scroll step, so Send always starts disabled when the checkbox is
         ' required. This setting and the %UserAcknowledgeHTMLCheckboxWanted% token are separate.
-        ' The checkbox gates Send only when both are on.
-        If CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "UserAcknowledgeHTMLCheckboxWanted", CType(False, String)), Boolean) Then
+        ' The checkbox gates Send only when both are on and the checkbox reached the page (table
+        ' mode drops it), so that there is always a way to enable Send.
+        If CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "UserAcknowledgeHTMLCheckboxWanted", CType(False, String)), Boolean) AndAlso
+            Not WebBrowser1.Document.GetElementById("Confirm") Is Nothing Then
 
             WireUpButtonEvents()
             cmdYes.Enabled = False
@@ -1303,7 +1307,11 @@ CatchError:
         ' that.
         If Not WebBrowser1.Document Is Nothing Then
 
-            VScrollBar1.Visible = True
+            ' As in DocumentCompleted, the bar shows only while scroll gating is on and the page
+            ' is taller than the browser. The bar restarts at the top, and so does the page it
+            ' scrolls.
+            VScrollBar1.Visible = m_userAcknowledgeWanted And WebBrowser1.Document.Body.ScrollRectangle.Height > WebBrowser1.Size.Height
+            If VScrollBar1.Visible Then WebBrowser1.Document.Window.ScrollTo(0, 0)
             VScrollBar1.Height = WebBrowser1.Height
             VScrollBar1.Maximum = WebBrowser1.Document.Body.ScrollRectangle.Height
             VScrollBar1.LargeChange = WebBrowser1.Document.Body.ClientRectangle.Height

@@ -40,16 +40,17 @@ Public Class frmPleaseWait
 
 		On Error GoTo ErrorHandler
 
-		' -1 means no progress has been stored. Only exactly 100 ends the wait early. Values 1 to
-		' 99 move the bar, which stays in its default 0 to 100 range.
-		Dim progress As Integer = GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "OCRProgress", -1)
+		' -1 means no progress has been stored, and text that is no number reads as 0. Only exactly
+		' 100 ends the wait early. Values 1 to 99 move the bar, which stays in its default 0 to 100
+		' range; values above 100 leave it as it is.
+		Dim progress As Integer = Val(GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle, m_section, "OCRProgress", -1))
 		If progress = 100 Then
 			m_timer.Stop()
 			WriteToLog("WaitForFile", "Progress on exit: " & progress)
 			Me.DialogResult = DialogResult.OK
 			Me.Close()
 		Else
-			If progress > 0 Then
+			If progress > 0 And progress < 100 Then
 				ProgressBar1.Value = progress
 				Me.Refresh()
 			End If

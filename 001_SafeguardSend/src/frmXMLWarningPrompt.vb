@@ -90,6 +90,8 @@ Public Class frmXMLWarningPrompt
     Public Function Ask(ByVal values As MsgBoxStyle, ByVal friendlyName As String, ByVal forceManualModal As Boolean) As MsgBoxResult
         On Error GoTo UI_ErrorHandler
         m_response = MsgBoxResult.No
+        ' The buttons Load shows follow the style asked for.
+        m_displayButtons = values
 
         Me.Text = friendlyName
         Me.TopLevel = True

@@ -26,9 +26,9 @@ Namespace Microsoft.Office.Interop.Outlook
         Private m_sender As AddressEntry
         Private m_sentOnBehalfOfName As String = ""
         Private m_account As Account
-        ''' <summary>The item's MAPI properties by schema name. A new mail carries its security flags
-        ''' (0: neither signed nor encrypted).</summary>
-        Friend ReadOnly Props As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {{PR_SECURITY_FLAGS, 0}}
+        ''' <summary>The item's MAPI properties by schema name. A new mail has none set, its security
+        ''' flags (PR_SECURITY_FLAGS) included: only a signed or encrypted mail carries them.</summary>
+        Friend ReadOnly Props As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
         Friend Sub New(app As Application, folder As Folder)
             m_app = app

@@ -83,6 +83,21 @@ Public Class SafeguardSendActionTests
         Assert.Equal(pressed, r.Result.ToString().Split({vbCrLf, vbLf}, StringSplitOptions.None).SingleOrDefault(Function(l) l.StartsWith("Pressed:")))
     End Sub
 
+    ''' <summary>Another compose window comes to the front as the mail is sent: the button is still
+    ''' pressed on the mail's own window.</summary>
+    <Fact>
+    Public Sub ShareFile_PressesTheButtonOnTheSentMailsOwnWindow()
+        Dim sent As MailItem = Nothing
+        Dim otherWindowInFront As Action(Of Microsoft.Office.Interop.Outlook.Application) =
+            Sub(app)
+                app.RibbonButtons.Add("Share")
+                AddHandler app.ItemSend, Sub(item As Object, ByRef cancel As Boolean) CType(app.CreateItem(OlItemType.olMailItem), MailItem).Display()
+            End Sub
+        Assert.Equal({True}, SendEach(Rule("Rule1ActionShareFileWanted = True", "Rule1ActionShareFileButtonText = Share"), otherWindowInFront,
+            Sub(mail) sent = mail, "To: carol@partner.org"))
+        Assert.Equal({"Share"}, sent.GetInspector.ExecutedButtons)
+    End Sub
+
     ''' <summary>AlwaysSendWanted sends a mail the rule stopped or the user declined, unless the user
     ''' cancelled the Standard prompt.</summary>
     <Theory>

@@ -135,4 +135,10 @@ Public Class SafeguardSendAttachmentTests
         Assert.Equal(wentAhead, SentWithHiddenPicture(matchType, count))
     End Sub
 
+    ''' <summary>GreaterThanOrEqualTo 0 reads "any attachments": a mail without one goes ahead.</summary>
+    <Fact>
+    Public Sub HasNumberOfAttachments_AnyAttachments_LetsAMailWithoutOneGo()
+        Assert.True(Sent(Input(StopRule("HasNumberOfAttachments", "HasAttachmentMatchType = 2", "HasNumberOfAttachmentsCount = 0"))))
+    End Sub
+
 End Class

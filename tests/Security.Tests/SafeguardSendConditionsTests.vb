@@ -157,7 +157,9 @@ Public Class SafeguardSendConditionsTests
     <InlineData("From: x@exempt.org", True)>
     <InlineData("User: Worker <w@example.com>", False)>
     Public Sub ExcludeFromDLSenders_BypassEveryRule(ByVal sender As String, ByVal wentAhead As Boolean)
-        Assert.Equal(wentAhead, Sent(Rule("AnySend") & vbLf & "Setting: ExcludeFromDL = boss@example.com;*@exempt.org", sender & "|To: carol@example.com"))
+        Assert.Equal(wentAhead, Sent(Rule("AnySend") & vbLf & "Setting: ExcludeFromDL = boss@example.com;*@exempt.org" & vbLf & "Setting: ShowPleaseWait = True",
+            sender & "|To: carol@example.com"))
+        Assert.DoesNotContain("frmPleaseWait", System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Select(Function(f) f.Name))
     End Sub
 
     <Theory>

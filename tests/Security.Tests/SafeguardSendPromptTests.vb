@@ -117,6 +117,21 @@ Public Class SafeguardSendPromptTests
         Assert.Equal(left, Listed(run))
     End Sub
 
+    ''' <summary>With ShowDomainsOnly the grid lists each recipient's domain; the user ticks
+    ''' @example.com and the attachments, so the unchecked @partner.org takes Carol off the mail.</summary>
+    <Fact>
+    Public Sub Grid_UncheckedDomainTakesItsRecipientsOff()
+        Dim shown As String() = Nothing
+        Dim run As SendRun = Send(Input("Grid", "UserAcknowledgeWanted = True", "DisplayStyleGridRemoveUnChecked = True", "ShowDomainsOnly = True"),
+            {DialogResult.Yes}, Sub(f)
+                                    shown = Rows(f)
+                                    Tick(f, 1, 5, 6)
+                                End Sub)
+        Assert.Equal({"Recipient @example.com", "Recipient @partner.org"}, shown.Take(2).ToArray())
+        Assert.True(run.WentAhead)
+        Assert.Equal("bob@example.com, figures.txt, plan.txt", Listed(run))
+    End Sub
+
     <Theory>
     <InlineData(DialogResult.Yes, True)>
     <InlineData(DialogResult.No, False)>
@@ -133,14 +148,21 @@ Public Class SafeguardSendPromptTests
         Assert.Equal(sent, run.WentAhead)
     End Sub
 
+    ''' <summary>The flat buttons' captions keep a colour of their own, unlike their background.</summary>
     <Theory>
     <InlineData(DialogResult.Yes, True)>
     <InlineData(DialogResult.No, False)>
     Public Sub Html_WritesThePageFromItsTemplateAndItsButtonDecides(ByVal answer As DialogResult, ByVal sent As Boolean)
         Dim template As String = Path.Combine(Path.GetDirectoryName(GetType(SafeguardSend.CSafeguardSend).Assembly.Location), "WarningContents-SafeguardSend.html")
+        Dim colours As Color() = Nothing
         Dim run As SendRun = Send(Input("HTML", "Rule1ActionDisplayHTMLPromptFile = " & template, "EditorContentsLocation = " & m_folder & "page.html",
-            "WhatToDisplay = <p>To: %EmailAddresses%</p><p>Keywords: %Keywords%</p><p>Files: %AttachmentNames%</p>", "IconCustomizationWanted = True"), answer)
+            "WhatToDisplay = <p>To: %EmailAddresses%</p><p>Keywords: %Keywords%</p><p>Files: %AttachmentNames%</p>", "IconCustomizationWanted = True",
+            "ButtonFlatStyleWanted = True"), {answer}, Sub(f)
+                                                          Dim yes As Control = f.Controls.Find("cmdYes", True)(0)
+                                                          colours = {yes.ForeColor, yes.BackColor}
+                                                      End Sub)
         Assert.Equal("frmHTMLWarningPrompt", Assert.Single(run.Dialogs).FormType)
+        Assert.NotEqual(colours(1).ToArgb(), colours(0).ToArgb())
         Assert.Equal(sent, run.WentAhead)
         Dim page As String = File.ReadAllText(m_folder & "page.html")
         Assert.Contains(">Check what leaves</p><p style=""color:Black;font-size:13.00pt;font-family:Calibri;font-weight:normal; text-align:left;"">" & Message & "</p>", page)

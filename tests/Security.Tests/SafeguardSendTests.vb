@@ -42,12 +42,14 @@ Public Class SafeguardSendTests
         End Try
     End Sub
 
+    ''' <summary>Keywords (rules 1 to 4), recipient count (5) and any send (6, with its message).</summary>
     <Fact>
     Public Sub RulesAreNumberedWithoutGapsWhenOnlySomePromptsAreOn()
         Dim file As String = SettingsFile("<PromptForKeywordsWanted>1</PromptForKeywordsWanted><ListOfKeywords><K>secret</K></ListOfKeywords>" &
-            "<PromptForNumberOfRecipientsWanted>1</PromptForNumberOfRecipientsWanted><NumberOfRecipients>3</NumberOfRecipients>")
-        Send(Input(file, "To: bob@example.com"))
-        Assert.Equal("5", GetSafeguardSetting("RuleCount"))
+            "<PromptForNumberOfRecipientsWanted>1</PromptForNumberOfRecipientsWanted><NumberOfRecipients>3</NumberOfRecipients>" &
+            "<PromptForAnySendWanted>1</PromptForAnySendWanted>")
+        Send(Input(file, "To: bob@example.com"), DialogResult.Yes)
+        Assert.Equal("6", GetSafeguardSetting("RuleCount"))
         Dim wanted As String() = {"SubjectContains", "BodyContains", "AttachmentNameContains", "AttachmentContains", "NumberOfRecipients"}
         For n As Integer = 1 To 5
             Assert.Equal("True", GetSafeguardSetting("Rule" & n & "Condition" & wanted(n - 1) & "Wanted"))
@@ -55,6 +57,8 @@ Public Class SafeguardSendTests
         Next
         Assert.Equal("secret", GetSafeguardSetting("Rule2ConditionBodyContains"))
         Assert.Equal("3", GetSafeguardSetting("Rule5ConditionNumberOfRecipients"))
+        Assert.Equal("True", GetSafeguardSetting("Rule6ConditionAnySendWanted"))
+        Assert.Equal("AnySend", GetSafeguardSetting("Rule6ActionDisplayPromptText"))
     End Sub
 
     <Fact>
@@ -116,16 +120,17 @@ Public Class SafeguardSendTests
         Assert.Equal(vbCrLf & Ann & Model & ",1,0", File.ReadAllText(tallies))
     End Sub
 
+    ''' <summary>Ann's line is found by her whole name: the line of Ann Authorson above it stays.</summary>
     <Fact>
     Public Sub TallyLineIsUpdatedInPlaceAndADeclinedSendCounted()
         Dim tallies As String = NewFolder() & "tallies.csv"
-        Dim zed As String = """Zed"",""zed@example.com""," & Model & ",4,4"
-        File.WriteAllText(tallies, vbCrLf & Ann & Model & ",2,0" & vbCrLf & zed)
+        Dim other As String = """Ann Authorson"",""anna@example.com""," & Model & ",4,4"
+        File.WriteAllText(tallies, vbCrLf & other & vbCrLf & Ann & Model & ",2,0")
         Dim settings As String = SettingsFile(OutsideRule, "<TalliesWanted>True</TalliesWanted><TalliesFilePath>" & tallies & "</TalliesFilePath>")
         Send(Input(settings, "To: carol@partner.test"), DialogResult.No)
-        Assert.Equal(vbCrLf & Ann & Model & ",3,1" & vbCrLf & zed, File.ReadAllText(tallies))
+        Assert.Equal(vbCrLf & other & vbCrLf & Ann & Model & ",3,1", File.ReadAllText(tallies))
         Send(Input(settings, "To: carol@partner.test"), DialogResult.Yes)
-        Assert.Equal(vbCrLf & Ann & Model & ",4,1" & vbCrLf & zed, File.ReadAllText(tallies))
+        Assert.Equal(vbCrLf & other & vbCrLf & Ann & Model & ",4,1", File.ReadAllText(tallies))
     End Sub
 
     <Fact>
@@ -138,7 +143,27 @@ Public Class SafeguardSendTests
         Dim lines As String() = File.ReadAllLines(folder & "SafeguardSendReporting.log")
         Assert.Equal(2, lines.Length)
         Assert.EndsWith(";" & vbTab & "UserName=Ann Author;" & vbTab & "Email=ann@example.com;" & vbTab & "Rule 1;" & vbTab &
-            "ViolationDetails=Domains Not Violation carol@partner.test;" & vbTab & "Asked=True;" & vbTab & "Declines=True;", lines(1))
+            "ViolationDetails=Attachments plan.txt Text Domains Not Violation carol@partner.test;" & vbTab & "Asked=True;" & vbTab & "Declines=True;", lines(1))
+    End Sub
+
+    ''' <summary>A reporting folder that is missing fails the check with a message and leaves the
+    ''' reporting log free for the next writer (another Outlook; here another thread).</summary>
+    <Fact>
+    Public Sub ReportingToAMissingFolderLeavesTheLogFree()
+        Dim folder As String = NewFolder() & "missing" & Path.DirectorySeparatorChar
+        Dim run As SendRun = Send(Input(SettingsFile(OutsideRule, "<ReportingWanted>True</ReportingWanted><ReportingLogDirectory>" & folder & "</ReportingLogDirectory>"),
+            "To: carol@partner.test"), DialogResult.Yes, DialogResult.OK)
+        Assert.Contains("Error occurred", run.Dialogs(1).Text)
+        Dim free As Boolean = False
+        Dim other As New Threading.Thread(Sub()
+                                              Using m As New Threading.Mutex(False, "D432EAFA-2C3C-4DDE-8807-DEBDFB152E3E")
+                                                  free = m.WaitOne(0)
+                                                  If free Then m.ReleaseMutex()
+                                              End Using
+                                          End Sub)
+        other.Start()
+        other.Join()
+        Assert.True(free)
     End Sub
 
 End Class

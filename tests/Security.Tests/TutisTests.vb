@@ -180,7 +180,8 @@ Public Class TutisTests
                 settings As New TutisSettings("ElnetoSoftware/LastUpdateCheck", "ElnetoSoftware/UpgradUserMsg", "ElnetoSoftware/UpgradingName"),
                 engine As New TutisEngineSide
             settings.Save("ElnetoSoftware", "UpgradeServerURL", server.URL)
-            settings.Remove("Safeguard Send", "AddInId")
+            settings.Save("Safeguard Send", "AddInId", "61")
+            settings.Remove("ElnetoSoftware", "SafeguardSend")
             Using New TutisInProcess(engine, Sub(openForm)
                                                  Dim available = TryCast(openForm, ElnetoShared.frmUpgradeAvailableEx)
                                                  If available Is Nothing Then Exit Sub
@@ -189,7 +190,8 @@ Public Class TutisTests
                                              End Sub)
                 Dim ready As String = engine.WaitForStart()
 
-                Assert.Empty(engine.SendAndCollect("4" & m_engine & "Safeguard Send; SafeguardSend; AddInVersion2=5.0.0", ready))
+                ' The licence check refuses the module; with no volume licence read, upgrades are still checked.
+                Assert.Equal({"6Safeguard Send"}, engine.SendAndCollect("4" & m_engine & "Safeguard Send; SafeguardSend; AddInVersion2=5.0.0", ready).ToArray())
 
                 Assert.Equal("Safeguard Send 5.1.0 is available." & vbCrLf & "You have version 5.0.0.", asked)
                 Assert.Equal("Safeguard Send", GetSetting("ElnetoSoftware", "ElnetoSoftware", "UpgradingName"))

@@ -764,6 +764,8 @@ HandleError:
                 bAllowedToSend = True
             End If
 
+            frmGPrompt.Dispose()
+            frmGPrompt = Nothing
         ElseIf (m_displayStyleWanted = "Basic") Then
             frmBPrompt = New frmBasicWarningPrompt
             frmBPrompt.MessageText = sMessage
@@ -821,6 +823,8 @@ HandleError:
                 bAllowedToSend = True
             End If
 
+            frmXPrompt.Dispose()
+            frmXPrompt = Nothing
         End If
 
         DisplayPrompt = bAllowedToSend
@@ -1063,9 +1067,8 @@ HandleError:
 
         ' The application is taken from the first item seen and reused on later calls.
         If m_olApp Is Nothing Then m_olApp = olItem.Application
-        ' This works on Outlook's active inspector, not on the window of olItem, so the button is
-        ' looked for on whichever inspector is in front.
-        oInspector = m_olApp.ActiveInspector
+        ' The button is looked for on the window of olItem itself, whichever window is in front.
+        oInspector = olItem.GetInspector
 
         'Get the invoke ShareFile button from the ribbon controls
         safeInspector = CreateObject("SSOutlook.SSSafeInspector")
@@ -1129,7 +1132,7 @@ HandleError:
             emailAddresses = New Collection(Of String)(GetListOfNonDLEmailAddress(olItem).Select(Function(a) a.ToLower).ToList())
             For Each emailAddress As String In emailAddresses
                 ' The grid lists addresses in lower case, so they are matched in lower case.
-                If UncheckInViolationAsAList.Contains(emailAddress) Then
+                If IsUncheckedAddress(UncheckInViolationAsAList, emailAddress) Then
                     Dim olRecipients As Outlook.Recipients = olItem.Recipients
                     ' The loop runs backwards so that deleting a recipient does not shift the ones
                     ' still to visit. Every recipient with the address is removed.
@@ -1151,9 +1154,9 @@ HandleError:
             ' This expands To-field distribution lists on the item itself. The next line re-reads
             ' the recipients so that list members can be matched and removed.
             emailAddresses = ExpandAllDlsAndCreateList(olItem)
-            emailAddresses = GetListOfNonDLEmailAddress(olItem)
+            emailAddresses = New Collection(Of String)(GetListOfNonDLEmailAddress(olItem).Select(Function(a) a.ToLower).ToList())
             For Each emailAddress As String In emailAddresses
-                If UncheckInViolationAsAList.Contains(emailAddress) Then
+                If IsUncheckedAddress(UncheckInViolationAsAList, emailAddress) Then
                     Dim olRecipients As Outlook.Recipients = olItem.Recipients
                     Dim msgRecipient As String
                     For i As Int32 = olRecipients.Count To 1 Step -1
@@ -1165,7 +1168,7 @@ HandleError:
                             msgRecipient = x.Address()
                         End If
 
-                        If msgRecipient = emailAddress Then
+                        If msgRecipient.ToLower = emailAddress Then
                             olRecipients(i).Delete()
                             emailAddressesInViolationAsAList.Remove(emailAddress)
                             ' In this pass only the first matching recipient is removed for each
@@ -1182,6 +1185,15 @@ HandleError:
         Dim sErrorMsg As String = "Error occurred.  Reason: " & Err.Description
         YSUtil_MsgBox(sErrorMsg, vbOKOnly, "SafeguardSend.CActions.RemoveUncheckedItems")
         Return emailAddressesInViolationAsAList
+    End Function
+
+    ''' <summary>
+    ''' Whether the grid entry of the (lower-case) address was left unchecked: the address itself,
+    ''' or with ShowDomainsOnly its "@domain" entry, which stands for every address in the domain.
+    ''' </summary>
+    Private Function IsUncheckedAddress(ByVal UncheckInViolationAsAList As Collection(Of String), ByVal emailAddress As String) As Boolean
+        Return UncheckInViolationAsAList.Contains(emailAddress) Or
+            UncheckInViolationAsAList.Any(Function(entry) entry.StartsWith("@") And emailAddress.EndsWith(entry))
     End Function
 
     Private Function RemoveUncheckedAttachments(ByVal olItem As Object, ByVal UncheckedAttachmentList As Collection(Of String)) As Boolean

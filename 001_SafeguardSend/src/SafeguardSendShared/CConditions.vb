@@ -409,7 +409,7 @@ ErrorHandler:
         'Only find violations if the user wants to look for them
         Dim ExcludeFromDL As String = GetSetting(CYSUtil.YSUtil_GetAppTitle, "SafeguardSend", "ExcludeFromDL", "")
         ' ExcludeFromDL lists senders, separated by ";", whose mail bypasses every condition. A
-        ' match returns False before any rule is evaluated.
+        ' match returns False before any rule is evaluated, once the please-wait form is closed.
         If ExcludeFromDL <> "" Then
 
             Dim mySender As Redemption.RDOAddressEntry
@@ -472,13 +472,13 @@ ErrorHandler:
                     'Have wildcard
                     If (senderName Like thePhrase) Or (senderEmailAddress Like thePhrase) Then
                         Globals.WriteToLog("ViolatesConditions", "Sender match " & senderName & " [" & senderEmailAddress & "] exit function ", False)
-                        Return False
+                        GoTo TearDown
                     End If
                 Else
                     'SMTP address and display name
                     If (senderName = thePhrase Or (senderEmailAddress = thePhrase)) Then
                         Globals.WriteToLog("ViolatesConditions", "Sender match " & senderName & " [" & senderEmailAddress & "] exit function ", False)
-                        Return False
+                        GoTo TearDown
                     End If
                 End If
             Next index
@@ -590,6 +590,7 @@ ErrorHandler:
         Next i
         myRealattachments = Nothing
 
+TearDown:
         If Not m_frmPleaseWait Is Nothing Then
             Globals.WriteToLog("ViolatedConditions", "Updating frmPleaseWait", False)
             m_frmPleaseWait.ProgressBar1.Value = 100
@@ -2030,6 +2031,7 @@ ErrorHandler:
                             tmpRDOAttachment.SaveAsFile(TempFileName)
                             Globals.WriteToLog("CheckAttachmentNameContains", "Checking zip file contents of " & AttachmentName, False)
                             Dim foundZip As String = CheckZipFileContents(TempFileName, AttachmentName, m_attachmentNameContains)
+                            IO.File.Delete(TempFileName)
                             If foundZip Then ruleViolated = True
                         End If
                         objKeywords = Nothing
@@ -2076,10 +2078,11 @@ ErrorHandler:
         CheckZipFileContents = False
 
         Dim strFullFilePath As String = zipFilePathName
+        Dim zipFile As C1.C1Zip.C1ZipFile = Nothing
 
         If C1.C1Zip.C1ZipFile.IsZipFile(strFullFilePath) Then
 
-            Dim zipFile As New C1.C1Zip.C1ZipFile(strFullFilePath)
+            zipFile = New C1.C1Zip.C1ZipFile(strFullFilePath)
             Dim zipEntryCollection As C1.C1Zip.C1ZipEntryCollection = zipFile.Entries
 
             Globals.WriteToLog("FindKeywordsInZIP", "Found " & zipEntryCollection.Count & " entries in " & strFullFilePath, False)
@@ -2138,6 +2141,7 @@ ErrorHandler:
                                 zipEntry.Extract(TempFileName)
                                 Globals.WriteToLog("CheckZipFileContents", "Checking zip file contents of " & zipFileName, False)
                                 If CheckZipFileContents(TempFileName, zipFileName, keywordList) Then CheckZipFileContents = True
+                                IO.File.Delete(TempFileName)
 
                             End If
 
@@ -2156,6 +2160,7 @@ ErrorHandler:
 
 ErrorHandler:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.CheckZipFileContents")
+        If zipFile IsNot Nothing Then zipFile.Close()
     End Function
 
     ''' <summary>
@@ -2183,7 +2188,8 @@ ErrorHandler:
         'May need to process attachment name together with other rules states later on
         If Me.m_hasAttachmentMatchType = AttachmentCountMatchType.GreaterThanOrEqualTo Then
             Globals.WriteToLog("CheckNumberOfAttachments", "RealAttachmentsCount: " & realAttachmentsCount & "; m_hasNumberOfAttachmentsCount: " & Me.m_hasNumberOfAttachmentsCount, False)
-            If realAttachmentsCount >= Me.m_hasNumberOfAttachmentsCount Then
+            ' A count of 0 reads "any attachments", so a mail without one does not violate.
+            If realAttachmentsCount >= Me.m_hasNumberOfAttachmentsCount And realAttachmentsCount > 0 Then
                 m_violatedConditions(ConditionEnum.HasNumberOfAttachments) = True
                 Dim i As Integer
                 For i = 0 To realAttachmentsCount - 1
@@ -2410,14 +2416,15 @@ ErrorHandler:
 
             j = 8
             FindRegularExpressionMatch(emailBody, m_bodyContains, ConditionEnum.BodyContains)
-        Else
+        ElseIf m_bodyContainsType <> "Does Not Contain" And m_bodyContainsType <> "does not contain" Then
             j = 12
 
 
             Dim matchTypeWanted As String
             ' This body pass uses the global MatchTypeWanted setting rather than BodyContainsType,
             ' and stops at the first matching phrase. It sets the BodyContains bit, which only
-            ' affects the verdict when BodyContains is wanted.
+            ' affects the verdict when BodyContains is wanted. A "does not contain" rule is left to
+            ' CheckBodyContains, as a found phrase is no violation there.
             matchTypeWanted = GetSetting(CYSUtil.YSUtil_GetAppTitle, "SafeguardSend", "MatchTypeWanted", "Wildcard Match")
 
             myKeywordsObj = New CKeywords

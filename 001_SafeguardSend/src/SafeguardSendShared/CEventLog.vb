@@ -16,8 +16,8 @@ Public Class CEventLog
 
         Dim lineNum As Integer = 2
 
-        ' Entries are always written under this source name in the Application log.
-        m_source = ".NET Runtime"
+        ' Entries are written under the caller's source name in the Application log.
+        m_source = source
 
         ' Creating a missing source needs administrator rights; a failure shows a message and the
         ' function returns False.
@@ -40,7 +40,8 @@ Err_Initialize:
         ' reach the caller.
         Dim Log = New EventLog(m_log, m_machine, m_source)
 
-        Log.WriteEntry("Safeguard Send: " & message, eventType, eventId)
+        Log.WriteEntry("Safeguard Send: " & message, eventType, eventId, category)
+        Log.Dispose()
 
         Return True
 

@@ -90,9 +90,12 @@ Partial Public Class CInspectorText
                 lineNum = 220
                 wkStr = Left(rtfText, rtfIndexPoint - 1)
                 lineNum = 222
-                ' Backslashes are doubled so RTF does not read them as control words. For example,
-                ' C:\Temp is written as C:\\Temp.
+                ' Backslashes are doubled so RTF does not read them as control words, and braces
+                ' are escaped so they open or close no group. For example, C:\Temp is written as
+                ' C:\\Temp and {x} as \{x\}.
                 newText = Replace(newText, "\", "\\")
+                newText = Replace(newText, "{", "\{")
+                newText = Replace(newText, "}", "\}")
                 lineNum = 224
                 ' The \par before and after puts the text in its own paragraph, and the closing
                 ' brace is added back.
@@ -264,6 +267,8 @@ Err_InsertTextAtCurrentPosition:
 Err_InsertTextAtStart:
         CYSUtil.YSUtil_MsgBox("Error occurred at line " & CStr(lineNum) & ".  Reason: " & Err.Description, MsgBoxResult.Ok,
         "CInspectorText.InsertTextAtStart")
+        ' The user's clipboard is put back when the paste failed after it was cleared.
+        If contents <> "" Then Clipboard.SetData(chosenFormat, contents)
         Exit Function
 
     End Function
@@ -425,6 +430,8 @@ Err_InsertTextAtStart:
 Err_InsertTextAtEnd:
         CYSUtil.YSUtil_MsgBox("Error occurred at line " & CStr(lineNum) & ".  Reason: " & Err.Description, MsgBoxResult.Ok,
             "CInspectorText.InsertTextAtEnd(Inspector)")
+        ' The user's clipboard is put back when the paste failed after it was cleared.
+        If contents <> "" Then Clipboard.SetData(chosenFormat, contents)
         Exit Function
 
     End Function
@@ -488,7 +495,7 @@ Err_InsertTextAtEnd:
             If textString.StartsWith("From:") Or textString.StartsWith("-----Original Message") Then
                 ' Insert before the preceding line with 1-line paragraph followed by the
                 ' "From:" or "-----Original Message" text.
-                If pos >= 2 Then
+                If pos >= 3 Then
                     ' Insert at the end of the line before the preceding paragraph
                     ' Also add a 1-line paragraph at the end of this line before the preceding paragraph
                     loc = pos - 2
