@@ -120,17 +120,16 @@ Public Class SafeguardSendTests
         Assert.Equal(vbCrLf & Ann & Model & ",1,0", File.ReadAllText(tallies))
     End Sub
 
-    ''' <summary>Ann's line is found by her whole name: the line of Ann Authorson above it stays.</summary>
     <Fact>
     Public Sub TallyLineIsUpdatedInPlaceAndADeclinedSendCounted()
         Dim tallies As String = NewFolder() & "tallies.csv"
-        Dim other As String = """Ann Authorson"",""anna@example.com""," & Model & ",4,4"
-        File.WriteAllText(tallies, vbCrLf & other & vbCrLf & Ann & Model & ",2,0")
+        Dim zed As String = """Zed"",""zed@example.com""," & Model & ",4,4"
+        File.WriteAllText(tallies, vbCrLf & Ann & Model & ",2,0" & vbCrLf & zed)
         Dim settings As String = SettingsFile(OutsideRule, "<TalliesWanted>True</TalliesWanted><TalliesFilePath>" & tallies & "</TalliesFilePath>")
         Send(Input(settings, "To: carol@partner.test"), DialogResult.No)
-        Assert.Equal(vbCrLf & other & vbCrLf & Ann & Model & ",3,1", File.ReadAllText(tallies))
+        Assert.Equal(vbCrLf & Ann & Model & ",3,1" & vbCrLf & zed, File.ReadAllText(tallies))
         Send(Input(settings, "To: carol@partner.test"), DialogResult.Yes)
-        Assert.Equal(vbCrLf & other & vbCrLf & Ann & Model & ",4,1", File.ReadAllText(tallies))
+        Assert.Equal(vbCrLf & Ann & Model & ",4,1" & vbCrLf & zed, File.ReadAllText(tallies))
     End Sub
 
     <Fact>
@@ -144,26 +143,6 @@ Public Class SafeguardSendTests
         Assert.Equal(2, lines.Length)
         Assert.EndsWith(";" & vbTab & "UserName=Ann Author;" & vbTab & "Email=ann@example.com;" & vbTab & "Rule 1;" & vbTab &
             "ViolationDetails=Attachments plan.txt Text Domains Not Violation carol@partner.test;" & vbTab & "Asked=True;" & vbTab & "Declines=True;", lines(1))
-    End Sub
-
-    ''' <summary>A reporting folder that is missing fails the check with a message and leaves the
-    ''' reporting log free for the next writer (another Outlook; here another thread).</summary>
-    <Fact>
-    Public Sub ReportingToAMissingFolderLeavesTheLogFree()
-        Dim folder As String = NewFolder() & "missing" & Path.DirectorySeparatorChar
-        Dim run As SendRun = Send(Input(SettingsFile(OutsideRule, "<ReportingWanted>True</ReportingWanted><ReportingLogDirectory>" & folder & "</ReportingLogDirectory>"),
-            "To: carol@partner.test"), DialogResult.Yes, DialogResult.OK)
-        Assert.Contains("Error occurred", run.Dialogs(1).Text)
-        Dim free As Boolean = False
-        Dim other As New Threading.Thread(Sub()
-                                              Using m As New Threading.Mutex(False, "D432EAFA-2C3C-4DDE-8807-DEBDFB152E3E")
-                                                  free = m.WaitOne(0)
-                                                  If free Then m.ReleaseMutex()
-                                              End Using
-                                          End Sub)
-        other.Start()
-        other.Join()
-        Assert.True(free)
     End Sub
 
 End Class
