@@ -27,11 +27,11 @@ Partial Public Class CSafeguardSend
 		' without requiring the inputs to the MSI.
 		' On Error Resume Next
 		If (Me.User = "VALDAZA") Then
-			Dim brTestAddIn As String
-			brTestAddIn = GetSetting("ElnetoSoftware", "ElnetoResiliency", "Version", "")
+			Dim storedVersion As String
+			storedVersion = GetSetting("ElnetoSoftware", "ElnetoResiliency", "Version", "")
 			' Defaults are written once per assembly version. After an upgrade they are written
 			' again and replace any values edited in the meantime.
-			If (brTestAddIn <> My.Application.Info.Version.ToString) Then
+			If (storedVersion <> My.Application.Info.Version.ToString) Then
 				SaveSetting("ElnetoSoftware", "ElnetoResiliency", "Version", My.Application.Info.Version.ToString)
 				SaveSetting("ElnetoSoftware", "ElnetoResiliency", "NotificationOnFailureWanted", "True")
 				SaveSetting("ElnetoSoftware", "ElnetoResiliency", "FailedEmailTo", "alerts@company.example; security@company.example")
@@ -49,7 +49,7 @@ Partial Public Class CSafeguardSend
     ''' </summary>
     Private Function FormXMLWarningPrompt() As Boolean
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         Dim htmlWarningFilePath As String
         htmlWarningFilePath = YSUtil_GetAppDataFolder(False) + "EditorContents.xml"
@@ -70,7 +70,7 @@ Partial Public Class CSafeguardSend
 
         Return True
 
-L0:
+eh:
         Dim sMsg As String
         sMsg = "Error occurred.  Reason: " + Err.Description
         YSUtil_MsgBox(sMsg, MsgBoxResult.Ok, "SafeguardSend.FormXMLWarningPrompt")
@@ -113,7 +113,7 @@ L0:
 
     Private Function FindRegularExpressionMatch(ByRef findIn As String, ByRef pattern As String) As Integer
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         If findIn <> "" Then
             If pattern <> "" Then
@@ -132,7 +132,7 @@ L0:
         End If
 
         Exit Function
-L0:
+eh:
         YSUtil_MsgBox("Error occurred.  Reason: " + Err.Description, _
             MsgBoxResult.Ok, "SafeguardSend.FindRegularExpressionMatch")
         Err.Clear()
@@ -145,7 +145,7 @@ L0:
 
     Private Sub CustomizeAppDataAndLogFilePath(ByVal newFolderLocation As String)
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         Dim currentFolderLocation As String
         ' line is a progress marker shown in the error message. It is not a source line number,
@@ -191,15 +191,15 @@ L0:
         End If
 
         Exit Sub
-L0:
+eh:
         YSUtil_MsgBox("Error occurred at line " & line & ".  Reason: " + Err.Description, _
-            CType(0, MsgBoxResult), "SafeguardSend.CustomizeAppDataAndLogFilePath")
+            MsgBoxStyle.OkOnly, "SafeguardSend.CustomizeAppDataAndLogFilePath")
 
     End Sub
 
-    Private Sub PrepareEditorContentsLocatfionForCitrix()
+    Private Sub PrepareEditorContentsLocationForCitrix()
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         Dim localDataFolder As String
         Dim myDocumentsPath As String = Environ("USERPROFILE")
@@ -219,7 +219,7 @@ L0:
         WriteToLog("PrepareEditorContents", "Saving new location: " + localDataFolder, False)
 
         Exit Sub
-L0:
+eh:
         YSUtil_MsgBox("Error occurred.  Reason: " + Err.Description, _
             MsgBoxResult.Ok, "SafeguardSend.PrepareEditorContentsLocationForCitrix")
 
@@ -231,27 +231,22 @@ L0:
     ''' </summary>
     Private Sub WriteReportingLog(ByVal rule As CRule, ByVal allowedToSend As Boolean, ByVal RuleViolationDetails As CViolationDetails)
 
-        Dim reportingFolder As String
         Dim reportingFilePath As String
         Dim askedLast As Boolean = True
         Dim declinesLast As Boolean = False
         Dim line As Integer
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         If GetSetting(YSUtil_GetAppTitle(), m_section, "ReportingWanted", "False") Then
 
             line = 2
-            reportingFolder = ""
             ' The directory setting is joined directly to the file name, so it needs a trailing
             ' separator. If it is empty, the result is a bare file name that resolves against the
             ' current directory.
             reportingFilePath = GetSetting(YSUtil_GetAppTitle(), m_section, "ReportingLogDirectory", "") & "SafeguardSendReporting.log"
 
             line = 4
-            Dim sRuleDetail As String = ""
-            Dim usedInterimMatch As Boolean = False
-            Dim conditions As CConditions = rule.Conditions
 
             Dim ruleNumberText As String = "Rule " & rule.RuleId
 
@@ -318,7 +313,7 @@ L0:
         End If
 
         Exit Sub
-L0:
+eh:
         YSUtil_MsgBox("Error occurred at line " & line & ".  Reason: " & Err.Description, _
             MsgBoxResult.Ok, "SafeguardSend.IncrementTally")
 
@@ -332,8 +327,7 @@ L0:
     Public Function RemoveExtraWhitespaceFromLine(ByRef line As String) As String
 
         Dim ReturnValue As String = ""
-        Dim endOfLine As String = vbCrLf
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         ' Remove embedded carriage returns
         line = Replace(line, vbTab, " ")
@@ -358,14 +352,14 @@ L0:
 
         Return ReturnValue
 
-L0:
+eh:
         YSUtil_MsgBox("Error occurred .  Reason: " + Err.Description, MsgBoxResult.Ok, "SafeguardSend.SaveReporting")
 
     End Function
 
     Public Sub SaveReportingLog(ByVal LogPath As String, ByVal outputString As String)
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         ' Safeguard Send presents similar criteria as Excellerator when having to use a mutex to ensure
         ' that multiple instances aren't saving to disk at the same time.
@@ -398,7 +392,7 @@ L0:
 
         Exit Sub
 
-L0:
+eh:
         YSUtil_MsgBox("Error occurred .  Reason: " + Err.Description, MsgBoxResult.Ok, "SafeguardSend.SaveReporting")
 
     End Sub
@@ -409,7 +403,7 @@ L0:
     ''' </summary>
     Private Sub IncrementTally(ByVal rule As CRule, ByVal allowedToSend As Boolean)
 
-        ' On Error GoTo L0
+        ' On Error GoTo eh
 
         Dim textLine As Integer
 
@@ -523,7 +517,7 @@ L0:
         End If
 
         Exit Sub
-L0:
+eh:
         YSUtil_MsgBox("Error occurred at line " & textLine & ".  Reason: " & Err.Description, _
             MsgBoxResult.Ok, "SafeguardSend.IncrementTally")
 

@@ -22,7 +22,7 @@ Partial Public Class CSafeguardSend
     ''' </summary>
     Private Function LoadFromFile(myFilePath As String) As String
 
-        On Error GoTo L0
+        On Error GoTo eh
         Dim loReader As IO.StreamReader
 
         loReader = New IO.StreamReader(myFilePath)
@@ -32,7 +32,7 @@ Partial Public Class CSafeguardSend
         loReader = Nothing
         Exit Function
 
-L0:
+eh:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.LoadFromFile")
         If loReader IsNot Nothing Then loReader.Dispose()
         Exit Function
@@ -46,7 +46,7 @@ L0:
     ''' </summary>
     Private Function FetchSettingsFromExchange(ByRef thePublicFolder As String) As Boolean
 
-        On Error GoTo L0
+        On Error GoTo eh
         Dim olApp As Microsoft.Office.Interop.Outlook.Application
         Dim olNameSpace
         Dim oSession As Redemption.RDOSession
@@ -91,7 +91,7 @@ L0:
         ' Returning here keeps the success path out of the error handler below.
         Return bOK
 
-L0:
+eh:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.FetchSettingsFromExchange")
         Exit Function
 
@@ -103,7 +103,7 @@ L0:
     ''' </summary>
     Private Function FetchSettingsFromNetworkLocation(theNetworkLocation As String) As Boolean
 
-        On Error GoTo L0
+        On Error GoTo eh
         Dim reader As StreamReader
         Dim settingsXml As String
 
@@ -124,7 +124,7 @@ L0:
 
         Return bOK
 
-L0:
+eh:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.FetchSettingsFromNetworkLocation")
         If reader IsNot Nothing Then reader.Close()
         Exit Function

@@ -16,10 +16,10 @@ Partial Public Class CSafeguardSend
     ''' message with the step reached and returns False.
     ''' </summary>
     Private Function ReadSettingsFromXML(theXMLString As String) As Boolean
-        ' Any exception from here on jumps to L0, which shows nStep and returns False without
+        ' Any exception from here on jumps to eh, which shows nStep and returns False without
         ' rethrowing. Settings saved before the failure stay saved, so an error late in the XML
         ' still leaves the earlier rules and entries written.
-        On Error GoTo L0
+        On Error GoTo eh
 
         Dim xmlDoc As Xml.XmlDocument = Nothing
         Dim xmlNode As Xml.XmlNode = Nothing
@@ -59,7 +59,7 @@ Partial Public Class CSafeguardSend
         Dim nStep As Integer = 2
 
         bResult = True
-        ' Malformed XML throws here and reaches L0 with nStep still 2, so the function returns
+        ' Malformed XML throws here and reaches eh with nStep still 2, so the function returns
         ' False before any setting is saved.
         xmlDoc.LoadXml(theXMLString)
         ' This line is reached only after a successful parse. bResult is not changed after being
@@ -852,11 +852,11 @@ Partial Public Class CSafeguardSend
             CYSUtil.YSUtil_MsgBox("XML Contents:" & theXMLString, MsgBoxResult.Ok, "SafeguardSend.ReadSettingsFromXML")
         End If
 
-        ' bResult is True whenever this line is reached, because parse and read errors go to L0
+        ' bResult is True whenever this line is reached, because parse and read errors go to eh
         ' instead.
         ReadSettingsFromXML = bResult
         Exit Function
-L0:
+eh:
         ' nStep and Err.Description are shown to the user in a message box. The return value stays
         ' False from the assignment at the top.
         CYSUtil.YSUtil_MsgBox("Error occurred at line " & nStep & ".  Reason: " & Err.Description, MsgBoxResult.Ok, "SafeguardSend.ReadSettingsFromXML")

@@ -18,8 +18,8 @@ Module Globals
 	End Structure
 
     Public Sub WriteToLog(ByVal functionName As String, ByVal msg As String, Optional ByVal forceIt As Boolean = False)
-        Dim Log_Renamed As New ElnetoShared.CLog
-        Log_Renamed.SaveMessage(m_section, functionName, msg, forceIt)
-        Log_Renamed = Nothing
+        Dim myLog As New ElnetoShared.CLog
+        myLog.SaveMessage(m_section, functionName, msg, forceIt)
+        myLog = Nothing
     End Sub
 End Module
