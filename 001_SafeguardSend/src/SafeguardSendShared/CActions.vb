@@ -218,77 +218,77 @@ Public Class CActions
         ' Returns a text describing what the rule does when executed
         On Error GoTo HandleError
         Dim sMsg As String = ""
-        Dim sLineBreak As String = ""
+        Dim sDescription As String = ""
 
         ' Prompt wanted?
         If (m_displayPromptWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
+            If (sDescription <> "") Then sDescription = sDescription & " and "
             If (m_displayStyleWanted = "Standard") Then
-                sLineBreak = sLineBreak & "Display a standard Windows prompt"
+                sDescription = sDescription & "Display a standard Windows prompt"
             ElseIf (m_displayStyleWanted = "Simple") Then
-                sLineBreak = sLineBreak & "Display a simple prompt"
+                sDescription = sDescription & "Display a simple prompt"
             ElseIf (m_displayStyleWanted = "Grid") Then
-                sLineBreak = sLineBreak & "Display a grid prompt"
+                sDescription = sDescription & "Display a grid prompt"
             ElseIf (m_displayStyleWanted = "Basic") Then
-                sLineBreak = sLineBreak & "Display a basic prompt"
+                sDescription = sDescription & "Display a basic prompt"
             ElseIf (m_displayStyleWanted = "HTML") Then
-                sLineBreak = sLineBreak & "Display an HTML based prompt"
+                sDescription = sDescription & "Display an HTML based prompt"
             ElseIf (m_displayStyleWanted = "XML") Then
-                sLineBreak = sLineBreak & "Display an XML based prompt"
+                sDescription = sDescription & "Display an XML based prompt"
             Else
-                sLineBreak = sLineBreak & "Unknown Display Prompt"
+                sDescription = sDescription & "Unknown Display Prompt"
             End If
         End If
 
         ' CC / BCC?
         If (m_ccbccWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
+            If (sDescription <> "") Then sDescription = sDescription & " and "
             If (m_ccbcc = rdoMailRecipientType.olBCC) Then
-                sLineBreak = sLineBreak & "BCC these recipients: " & m_ccbccRecipients
+                sDescription = sDescription & "BCC these recipients: " & m_ccbccRecipients
             Else
-                sLineBreak = sLineBreak & "CC these recipients: " & m_ccbccRecipients
+                sDescription = sDescription & "CC these recipients: " & m_ccbccRecipients
             End If
         End If
 
         ' Add text to subject?
         If (m_addTextToSubjectWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
+            If (sDescription <> "") Then sDescription = sDescription & " and "
             If (m_addTextToSubjectStyle = "Prepend") Then
-                sLineBreak = sLineBreak & "Prepend this text to the subject: " & m_addTextToSubject
+                sDescription = sDescription & "Prepend this text to the subject: " & m_addTextToSubject
             ElseIf (m_addTextToSubjectStyle = "Append") Then
-                sLineBreak = sLineBreak & "Append this text to the subject: " & m_addTextToSubject
+                sDescription = sDescription & "Append this text to the subject: " & m_addTextToSubject
             ElseIf (m_addTextToSubjectStyle = "Substitute") Then
-                sLineBreak = sLineBreak & "Substitute the subject with this text: " & m_addTextToSubject
+                sDescription = sDescription & "Substitute the subject with this text: " & m_addTextToSubject
             Else
-                sLineBreak = sLineBreak & "Unknown Subject Alteration"
+                sDescription = sDescription & "Unknown Subject Alteration"
             End If
         End If
 
         ' Add text to body?
         If (m_addTextToBodyWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
+            If (sDescription <> "") Then sDescription = sDescription & " and "
             If (m_addTextToBodyStyle = "Top") Then
-                sLineBreak = sLineBreak & "Add this text at the top of the email body: " & m_addTextToBody
+                sDescription = sDescription & "Add this text at the top of the email body: " & m_addTextToBody
             ElseIf (m_addTextToBodyStyle = "Bottom") Then
-                sLineBreak = sLineBreak & "Add this text to the bottom of the email body: " & m_addTextToBody
+                sDescription = sDescription & "Add this text to the bottom of the email body: " & m_addTextToBody
             Else
-                sLineBreak = sLineBreak & "Unknown Email Body Alteration"
+                sDescription = sDescription & "Unknown Email Body Alteration"
             End If
         End If
 
         ' Invoke ShareFile encryption?
         If (m_shareFileWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
-            sLineBreak = sLineBreak & "Invoke ShareFile encryption on the email and/or any attachments"
+            If (sDescription <> "") Then sDescription = sDescription & " and "
+            sDescription = sDescription & "Invoke ShareFile encryption on the email and/or any attachments"
         End If
 
         ' Stop the message wanted?
         If (m_stopMessageWanted) Then
-            If (sLineBreak <> "") Then sLineBreak = sLineBreak & " and "
-            sLineBreak = sLineBreak & "Do not allow the message to be sent"
+            If (sDescription <> "") Then sDescription = sDescription & " and "
+            sDescription = sDescription & "Do not allow the message to be sent"
         End If
 
-        AsText = sLineBreak
+        AsText = sDescription
         Exit Function
 
 HandleError:
@@ -858,9 +858,9 @@ HandleError:
 
         sCCBCCRecipients = Me.m_ccbccRecipients
         If (Me.m_ccbcc = rdoMailRecipientType.olBCC) Then
-            Globals_Renamed.WriteToLog("CCIt", "Preparing BCC to " & CStr(sCCBCCRecipients), False)
+            Globals_Renamed.WriteToLog("CCIt", "Preparing BCC to " & sCCBCCRecipients, False)
         Else
-            Globals_Renamed.WriteToLog("CCIt", "Preparing to CC to " & CStr(sCCBCCRecipients), False)
+            Globals_Renamed.WriteToLog("CCIt", "Preparing to CC to " & sCCBCCRecipients, False)
         End If
 
         lineToContinue = 6
@@ -891,9 +891,9 @@ HandleError:
                 ' sending.
                 bResolved = oRecipient.Resolve
                 If (bResolved) Then
-                    Globals_Renamed.WriteToLog("CCIt", "Successfully added " & CStr(sRecipient) & " as a recipient", False)
+                    Globals_Renamed.WriteToLog("CCIt", "Successfully added " & sRecipient & " as a recipient", False)
                 Else
-                    Globals_Renamed.WriteToLog("CCIt", "Failed to resolve address '" & CStr(sRecipient) & "'...sending message anyway", False)
+                    Globals_Renamed.WriteToLog("CCIt", "Failed to resolve address '" & sRecipient & "'...sending message anyway", False)
                 End If
 
                 lineToContinue = 14
@@ -908,7 +908,7 @@ HandleError:
 
             oRecipient = oRecipients.Add(sRecipient)
             If (oRecipient Is Nothing) Then
-                Globals_Renamed.WriteToLog("CCIt", "Error occurred.  Failed to create recipient with address '" & CStr(sRecipient) & "'", False)
+                Globals_Renamed.WriteToLog("CCIt", "Error occurred.  Failed to create recipient with address '" & sRecipient & "'", False)
             Else
                 lineToContinue = 16
                 oRecipient.Type = oType
@@ -983,14 +983,14 @@ HandleError:
         On Error GoTo HandleError
         Dim bRC As Boolean
         Dim myAddActionObj As CInspectorText = New CInspectorText
-        Dim myLoc As String
+        Dim myText As String
         Dim myStyle As String
 
         myStyle = Me.m_addTextToBodyStyle
-        myLoc = Me.m_addTextToBody
+        myText = Me.m_addTextToBody
         ' The configured text and style go to CInspectorText.InsertText. Its result alone decides
         ' whether PerformActions saves.
-        bRC = myAddActionObj.InsertText(myRDOMail, myLoc, myStyle)
+        bRC = myAddActionObj.InsertText(myRDOMail, myText, myStyle)
         myAddActionObj = Nothing
 
         AddBodyText = bRC
@@ -1060,7 +1060,7 @@ HandleError:
         Dim controlCount As Integer
         Dim pauseUntil As Date
         Dim pauseStatus As Boolean
-        Dim Fred As Integer
+        Dim controlIndex As Integer
 
         buttonText = Me.m_shareFileButtonText
         Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Looking for button text: " & buttonText, False)
@@ -1078,8 +1078,8 @@ HandleError:
         controlCount = safeRibbonControls.Count
 
         Dim bodyText As String
-        For Fred = 1 To controlCount
-            safeRibbonControl = safeRibbonControls.Item(Fred)
+        For controlIndex = 1 To controlCount
+            safeRibbonControl = safeRibbonControls.Item(controlIndex)
             Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
             ' The control's Name must equal ShareFileButtonText. There is no Exit For, so every
             ' matching control is executed.
@@ -1164,8 +1164,8 @@ HandleError:
                         If (olRecipients(i).AddressEntry.Type = "EX") Then
                             msgRecipient = GetSMTPAddressForRecipient(olRecipients.Item(i))
                         Else
-                            Dim x As Outlook.Recipient = olRecipients(i)
-                            msgRecipient = x.Address()
+                            Dim olRecipient As Outlook.Recipient = olRecipients(i)
+                            msgRecipient = olRecipient.Address()
                         End If
 
                         If msgRecipient.ToLower = emailAddress Then
@@ -1197,7 +1197,6 @@ HandleError:
     End Function
 
     Private Function RemoveUncheckedAttachments(ByVal olItem As Object, ByVal UncheckedAttachmentList As Collection(Of String)) As Boolean
-        Dim emailAddressesInViolation As New Collection(Of String)
         On Error GoTo HandleError
         'remove the unchecked attachments
         If (UncheckedAttachmentList.Count <> 0) Then
@@ -1221,7 +1220,7 @@ HandleError:
     ''' </summary>
     Public Function GetListOfNonDLEmailAddress(ByVal olItem As Object) As Collection(Of String)
         ' Returns a list of the non distribution list recipient email addresses located in the To, CC, BCC fields
-        Dim listOAddresses As New Collection(Of String)
+        Dim listOfAddresses As New Collection(Of String)
         Dim lineToContinue As Integer
 
         Try
@@ -1241,13 +1240,13 @@ HandleError:
                             ' AddressEntry.Address, or their name when that read throws.
                             If oRecipients(i).AddressEntry.Type = "EX" Then
                                 Dim SMTP As String = GetSMTPAddressForRecipient(oRecipients(i))
-                                listOAddresses.Add(SMTP)
+                                listOfAddresses.Add(SMTP)
                             Else
                                 Try
-                                    listOAddresses.Add(oRecipients(i).AddressEntry.Address)
+                                    listOfAddresses.Add(oRecipients(i).AddressEntry.Address)
                                     Globals_Renamed.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Address, False)
                                 Catch ex1 As System.Exception
-                                    listOAddresses.Add(oRecipients(i).AddressEntry.Name)
+                                    listOfAddresses.Add(oRecipients(i).AddressEntry.Name)
                                     Globals_Renamed.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Name, False)
                                 End Try
                             End If
@@ -1271,7 +1270,7 @@ HandleError:
             Dim sDescr As String = "SafeguardSend.CActions.GetListOfNonDLEmailAddress"
             YSUtil_MsgBox(sMsg, MsgBoxResult.Ok, sDescr)
         End Try
-        Return listOAddresses
+        Return listOfAddresses
     End Function
     ''' <summary>
     ''' Only To recipients are considered. The returned collection is never filled: it comes back
@@ -1279,7 +1278,7 @@ HandleError:
     ''' </summary>
     Private Function ExpandAllDlsAndCreateList(ByVal olItem As Object) As Collection(Of String)
         Dim addresses As Outlook.Recipients = Nothing
-        Dim listOAddresses As New Collection(Of String)
+        Dim listOfAddresses As New Collection(Of String)
         Dim i, j, iCount As Integer
         Dim deleteItem As Boolean = True
         Dim expandAgain As Boolean
@@ -1361,12 +1360,12 @@ HandleError:
                 ' Newly added names are resolved before the recipients are scanned again.
                 addresses.ResolveAll()
             Loop
-            Return listOAddresses
+            Return listOfAddresses
         Catch ex As System.Exception
             Dim sMsg As String = "Error occurred at line " & lineToContinue & ".  Reason: " & Err.Description
             Dim sDescr As String = "SafeguardSend.CActions.ExpandAllContactGroupsInToField"
             YSUtil_MsgBox(sMsg, MsgBoxResult.Ok, sDescr)
-            Return listOAddresses
+            Return listOfAddresses
         End Try
     End Function
     ''' <summary>

@@ -423,14 +423,14 @@ ErrorHandler:
                 mySender = myRDOMail.SentOnBehalfOf
                 Globals.WriteToLog("ViolatesConditions", "Checking sentOnBehalfOfName " & myRDOMail.SentOnBehalfOfName, False)
                 Globals.WriteToLog("ViolatesConditions", "Checking sender.Address " & myRDOMail.SentOnBehalfOfEmailAddress, False)
-                senderName = myRDOMail.SentOnBehalfOfName.ToString.ToLower
-                senderEmailAddress = myRDOMail.SentOnBehalfOfEmailAddress.ToLower.ToString.ToLower
+                senderName = myRDOMail.SentOnBehalfOfName.ToLower
+                senderEmailAddress = myRDOMail.SentOnBehalfOfEmailAddress.ToLower
             Else
                 Globals.WriteToLog("ViolatesConditions", "SentOnBehalfOf is null", False)
                 If myRDOMail.Sender IsNot Nothing Then
                     mySender = myRDOMail.Sender
-                    senderEmailAddress = myRDOMail.SenderEmailAddress.ToLower.ToString.ToLower
-                    senderName = myRDOMail.SenderName.ToString.ToLower
+                    senderEmailAddress = myRDOMail.SenderEmailAddress.ToLower
+                    senderName = myRDOMail.SenderName.ToLower
                     Globals.WriteToLog("ViolatesConditions", "Checking sender.Name " & mySender.Name, False)
                     Globals.WriteToLog("ViolatesConditions", "Checking sender.Address " & mySender.SMTPAddress, False)
                 Else
@@ -1018,14 +1018,14 @@ ErrorHandler:
                         j = 14
                         recipientCount = recipientCount + CheckRecipientsDL(myAddressEntry, emailFromDomain, showEveryEmailAddress, emailToDomains)
                     Else
-                        Dim hash2 As String = GetHash(myAddressEntry.EntryID)
+                        Dim memberHash As String = GetHash(myAddressEntry.EntryID)
 
                         'No reason to check the member's own entries here.  Simply store the reference here.  Worry about the member when you get there
                         Dim memberCache As New DLCache
                         memberCache.Name = emailDisplayName
                         memberCache.SMTPAddress = emailSMTPAddress
 
-                        m_DLCache.TryAdd(hash2, memberCache)
+                        m_DLCache.TryAdd(memberHash, memberCache)
                     End If
 
                     If emailSMTPAddress = "" Then
@@ -1308,9 +1308,9 @@ ErrorHandler:
                 FindRegularExpressionMatch(emailSMTPAddress, m_havingDomains, ConditionEnum.HavingDomains, emailSMTPAddress)
                 FindRegularExpressionMatch(emailDisplayName, m_havingDomains, ConditionEnum.HavingDomains, emailSMTPAddress)
             Else
-                Dim NotHavingDomainsObj As New CKeywords
-                NotHavingDomainsObj.KeywordListDelimiter = ";"
-                NotHavingDomainsObj.KeywordList = m_havingDomains
+                Dim HavingDomainsObj As New CKeywords
+                HavingDomainsObj.KeywordListDelimiter = ";"
+                HavingDomainsObj.KeywordList = m_havingDomains
 
                 Dim compareEmail As Boolean = False
                 ' Full addresses are compared only when some entry contains "@", and display names
@@ -1327,8 +1327,8 @@ ErrorHandler:
 
                 firewallDomainExistsInList = False
                 Dim theName As String = ""
-                For i = 0 To NotHavingDomainsObj.PhraseCount - 1
-                    theName = NotHavingDomainsObj.PhraseItem(i)
+                For i = 0 To HavingDomainsObj.PhraseCount - 1
+                    theName = HavingDomainsObj.PhraseItem(i)
                     Globals.WriteToLog("CheckForRecipientViolations", "Comparing with '" & theName & "'", False)
                     Dim compareResult As Integer = CYSUtil.YSUtil_Compare(emailToDomain, theName)
                     If compareResult Then
@@ -1351,7 +1351,7 @@ ErrorHandler:
                     End If
                 Next i
 
-                NotHavingDomainsObj = Nothing
+                HavingDomainsObj = Nothing
 
                 If firewallDomainExistsInList Then
                     m_violatedConditions(ConditionEnum.HavingDomains) = True
@@ -1374,9 +1374,9 @@ ErrorHandler:
                 FindRegularExpressionMatch(emailSMTPAddress, m_notHavingDomains, ConditionEnum.NotHavingDomains, emailSMTPAddress)
                 FindRegularExpressionMatch(emailDisplayName, m_notHavingDomains, ConditionEnum.NotHavingDomains, emailSMTPAddress)
             Else
-                Dim HavingDomainsObj As New CKeywords
-                HavingDomainsObj.KeywordListDelimiter = ";"
-                HavingDomainsObj.KeywordList = m_notHavingDomains
+                Dim NotHavingDomainsObj As New CKeywords
+                NotHavingDomainsObj.KeywordListDelimiter = ";"
+                NotHavingDomainsObj.KeywordList = m_notHavingDomains
 
                 Globals.WriteToLog("CheckForRecipientViolations", "Rule NotHavingDomains: Looking at email address '" & cleanSMTPAddress & "'", False)
 
@@ -1393,8 +1393,8 @@ ErrorHandler:
                 ' its address or its display name.
                 firewallDomainExistsInList = False
                 Dim theName As String = ""
-                For i = 0 To HavingDomainsObj.PhraseCount - 1
-                    theName = HavingDomainsObj.PhraseItem(i)
+                For i = 0 To NotHavingDomainsObj.PhraseCount - 1
+                    theName = NotHavingDomainsObj.PhraseItem(i)
                     Globals.WriteToLog("CheckForRecipientViolations", "Comparing domain with '" & theName & "'", False)
                     Dim compareResult As Integer = CYSUtil.YSUtil_Compare(emailToDomain, theName)
                     If compareResult Then
@@ -1418,7 +1418,7 @@ ErrorHandler:
                     End If
                 Next i
 
-                HavingDomainsObj = Nothing
+                NotHavingDomainsObj = Nothing
 
                 If Not firewallDomainExistsInList Then
                     'rule 2 is violated (for this particular recipient) if NONE of the
@@ -1648,7 +1648,7 @@ ErrorHandler:
         myRDOAccount = Nothing
         Exit Sub
 ErrorHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, CType(vbOKOnly, MsgBoxResult), "SafeguardSend.CConditions.FetchSenderByAccount")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOKOnly, "SafeguardSend.CConditions.FetchSenderByAccount")
     End Sub
 
     ''' <summary>
@@ -1860,15 +1860,14 @@ ErrorHandler:
         'Check if attachments' "Content" violates filter rules
 
         thePhrase = ""
-        Dim boogers As Boolean = True
 
         j = 10
         Dim theRules As New CRules
         If theRules.Load Then
 
-            For index2 As Integer = 0 To theRules.Count - 1
+            For ruleIndex As Integer = 0 To theRules.Count - 1
 
-                Dim myRule As CRule = theRules.Item(index2)
+                Dim myRule As CRule = theRules.Item(ruleIndex)
 
                 Dim myConditions As CConditions = myRule.Conditions
 
@@ -1922,7 +1921,7 @@ ErrorHandler:
                 myRule = Nothing
 
 
-            Next index2
+            Next ruleIndex
 
         End If
 
@@ -2030,7 +2029,7 @@ ErrorHandler:
                             Globals.WriteToLog("CheckAttachmentNameContains", "Saving zip file to " & TempFileName, False)
                             tmpRDOAttachment.SaveAsFile(TempFileName)
                             Globals.WriteToLog("CheckAttachmentNameContains", "Checking zip file contents of " & AttachmentName, False)
-                            Dim foundZip As String = CheckZipFileContents(TempFileName, AttachmentName, m_attachmentNameContains)
+                            Dim foundZip As Boolean = CheckZipFileContents(TempFileName, AttachmentName, m_attachmentNameContains)
                             IO.File.Delete(TempFileName)
                             If foundZip Then ruleViolated = True
                         End If

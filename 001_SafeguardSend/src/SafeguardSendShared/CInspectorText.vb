@@ -41,7 +41,7 @@ Partial Public Class CInspectorText
 
         Dim lineNum As Integer
 
-        If myRDOMail.BodyFormat = 2 Then        ' HTML
+        If myRDOMail.BodyFormat = Microsoft.Office.Interop.Outlook.OlBodyFormat.olFormatHTML Then        ' HTML
             ' givenText goes in unescaped, so any markup inside it is rendered and a literal < or
             ' & must already be encoded.
             newText = "<p>" & givenText & "</p>"
@@ -74,7 +74,7 @@ Partial Public Class CInspectorText
 
                 End If
             End If
-        ElseIf myRDOMail.BodyFormat = 3 Then    ' RTF
+        ElseIf myRDOMail.BodyFormat = Microsoft.Office.Interop.Outlook.OlBodyFormat.olFormatRichText Then    ' RTF
             newText = givenText
             lineNum = 200
             Dim rtfText As String

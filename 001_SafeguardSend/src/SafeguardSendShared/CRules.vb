@@ -76,7 +76,7 @@ LocalErr:
         Dim rule As CRule
 
         For i = 0 To m_rules.Count - 1
-            rule = CType(m_rules(i), CRule)
+            rule = m_rules(i)
             If RuleId = rule.RuleId Then
                 Return rule
             Else
@@ -101,7 +101,7 @@ LocalErr:
         ' loop from indexing past the shortened list. Only the first matching rule is removed, and
         ' rules after it keep their old ids until Save renumbers them.
         For i = 0 To m_rules.Count - 1
-            rule = CType(m_rules(i), CRule)
+            rule = m_rules(i)
             If RuleId = rule.RuleId Then
                 m_rules.RemoveAt(i)
                 Return True
@@ -345,7 +345,7 @@ LocalErr:
             iLineNo = 4    'set the rule's ID number to the correct base1 index (!)
 
             Dim r As CRule
-            r = CType(m_rules.Item(n - 1), CRule)
+            r = m_rules.Item(n - 1)
             ' RuleId is reset to the rule's 1-based position, so after Save, Item(i) holds the
             ' rule whose RuleId is i + 1, the same numbering Load gives and the same n used in the
             ' Rule{n} keys.

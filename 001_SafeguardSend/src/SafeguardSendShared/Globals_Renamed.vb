@@ -270,7 +270,7 @@ Module Globals_Renamed
         If pos = 0 Then
 
             ' shouldn't get here (unless it is a REALLY bad SMTP address)
-            CYSUtil.YSUtil_MsgBox("Error occurred fetching domain for SMTP: '" & mySMTPAddress & "'", 0, "")
+            CYSUtil.YSUtil_MsgBox("Error occurred fetching domain for SMTP: '" & mySMTPAddress & "'", MsgBoxStyle.OkOnly, "")
 
         Else
             ' strip everything before/including the '@' to select just the domain
@@ -367,7 +367,7 @@ Module Globals_Renamed
 ' than the partial tally.
 lbl_error:
 
-        CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, 0, "SafeguardSend.GetExternalDomainCount")
+        CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SafeguardSend.GetExternalDomainCount")
 
         Exit Function
 
