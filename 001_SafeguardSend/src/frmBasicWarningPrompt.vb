@@ -199,7 +199,7 @@ Public Class frmBasicWarningPrompt
         Exit Function
 
 AHError:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description & " Error Number: {" & Err.Number & "}", 0, "SafeguardSend.Ask")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description & " Error Number: {" & Err.Number & "}", MsgBoxStyle.OkOnly, "SafeguardSend.Ask")
 
     End Function
 
@@ -207,7 +207,7 @@ AHError:
     Private Sub frmHTMLXMLWarningPrompt_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         On Error GoTo ErrorHandler
 
-        Dim message As String
+        Dim titleText As String
         Dim lastWidth As Integer
         Dim lastHeight As Integer
         Dim newFormSize As System.Drawing.Size
@@ -362,12 +362,12 @@ AHError:
         End If
 
         'Load title and message text from calling app
-        message = m_displayTitleText
+        titleText = m_displayTitleText
         ' An unset title (Nothing) also compares equal to "" here and falls back to the default.
-        If message = "" Then
-            message = m_defaultTitleText
+        If titleText = "" Then
+            titleText = m_defaultTitleText
         End If
-        lblTitleText.Text = message
+        lblTitleText.Text = titleText
         lblMessageText.Text = m_messageText
 
         'Add UserAcknowledgeWanted property
@@ -381,7 +381,7 @@ AHError:
 
         Exit Sub
 ErrorHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, 0, "SafeguardSend.frmHTMLWarningPrompt.Load")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SafeguardSend.frmHTMLWarningPrompt.Load")
     End Sub
 
     Private Sub InitializeGrid()
@@ -414,12 +414,10 @@ ErrorHandler:
 
     Private Sub FillGrid(ByVal whatToDisplay As String)
         Dim i As Integer
-        Dim maxLoopCount As Integer = 2
 
         WriteToLog("frmBasicWarningPrompt.FillGrid", "WhatToDisplay: " & whatToDisplay, False)
 
         'Write to log what recipients we are adding
-        maxLoopCount = 26
         If m_userAcknowledgeWanted Then
             ' Yes stays disabled until AfterEdit finds every row ticked. EnabledChanged then
             ' recolours it.
@@ -569,7 +567,7 @@ AEError:
         End If
         Exit Sub
 ResizeError:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, 0, "SafeguardSend.Resize")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SafeguardSend.Resize")
         Exit Sub
     End Sub
 

@@ -66,7 +66,7 @@ Friend Class frmGridWarningPrompt
         Dim l_allowResizing As Boolean
         Dim l_caption As String
         Dim l_BackgroundColor As String
-        Dim l_BackgroundColor2 As Color
+        Dim l_BackgroundColorValue As Color
 
         Dim l_errorNumber As Integer = 2
 
@@ -205,10 +205,10 @@ Friend Class frmGridWarningPrompt
             l_BackgroundColor = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "GridBackgroundColor", "#FFFFFF")
             ' FromHtml expects a value such as "#FFFFFF". An unreadable value raises an error and
             ' sends Load to ErrHandler.
-            l_BackgroundColor2 = System.Drawing.ColorTranslator.FromHtml(l_BackgroundColor)
-            Me.lblConfirmationMessage.BackColor = l_BackgroundColor2
-            Me.BackColor = l_BackgroundColor2
-            Me.Frame1.BackColor = l_BackgroundColor2
+            l_BackgroundColorValue = System.Drawing.ColorTranslator.FromHtml(l_BackgroundColor)
+            Me.lblConfirmationMessage.BackColor = l_BackgroundColorValue
+            Me.BackColor = l_BackgroundColorValue
+            Me.Frame1.BackColor = l_BackgroundColorValue
             WriteToLog("frmGridWarningPrompt.Load", "GridBackgroundColor: " & l_BackgroundColor, False)
         End If
 
@@ -585,8 +585,8 @@ ErrHandler:
 
         Dim l_count As Integer
         Dim l_DisplayGridCheckResults As String
-        Dim l_ValueCollection As String
-        Dim l_TypeCollection As String
+        Dim l_RowValue As String
+        Dim l_RowType As String
 
         ' Rows.Count is 0 only if InitializeGrid never ran, for example when Load stopped early.
         ' In that case both unchecked lists keep their previous values, which is Nothing if they
@@ -604,21 +604,21 @@ ErrHandler:
 
             If l_DisplayGridCheckResults = CheckEnum.Unchecked Then
 
-                l_TypeCollection = Me.grdExternalRecipients.GetData(l_count, 1).ToString
+                l_RowType = Me.grdExternalRecipients.GetData(l_count, 1).ToString
 
-                If l_TypeCollection = "Recipient" Then
+                If l_RowType = "Recipient" Then
 
-                    l_ValueCollection = Me.grdExternalRecipients.GetData(l_count, 2).ToString
+                    l_RowValue = Me.grdExternalRecipients.GetData(l_count, 2).ToString
 
-                    UncheckedList.Add(l_ValueCollection)
+                    UncheckedList.Add(l_RowValue)
 
                 End If
 
-                If l_TypeCollection = "Attachment" Then
+                If l_RowType = "Attachment" Then
 
-                    l_ValueCollection = Me.grdExternalRecipients.GetData(l_count, 2).ToString
+                    l_RowValue = Me.grdExternalRecipients.GetData(l_count, 2).ToString
 
-                    UncheckedAttachmentList.Add(l_ValueCollection)
+                    UncheckedAttachmentList.Add(l_RowValue)
 
                 End If
 

@@ -224,18 +224,18 @@ CatchError:
 
         If CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonFlatStyleWanted", CType(False, String)), Boolean) = True Then
 
-            Dim colorText1 As String
+            Dim colorText As String
             Dim backColor As Color
             Dim foreColor As Color
 
             ' check if there is an override for flat style
             Dim newStyle As FlatStyle = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonFlatStyle", CType(System.Windows.Forms.FlatStyle.Flat, String)), Integer)
 
-            colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColor", "#333333"), String)
-            backColor = Drawing.ColorTranslator.FromHtml(colorText1)
+            colorText = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColor", "#333333")
+            backColor = Drawing.ColorTranslator.FromHtml(colorText)
 
-            colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#FFFFFF"), String)
-            foreColor = Drawing.ColorTranslator.FromHtml(colorText1)
+            colorText = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonForeColor", "#FFFFFF")
+            foreColor = Drawing.ColorTranslator.FromHtml(colorText)
 
             ' Change appearance of buttons
             cmdYes.FlatStyle = newStyle
@@ -770,7 +770,7 @@ CatchError:
             strArgs = strArgs.Replace("%TableHTML%", strArgsHTMLTable)
         Else
 
-            strHTMLTableStyle = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyle", "<style> table#t01 {font-family: arial, sans-serif; border-collapse: collapse; width: 97%;} th#t01 {border: 1px solid #dddddd; text-align: left; padding: 8px; background-color: #dddddd} td#t01 {border: 1px solid #dddddd; text-align: left; padding: 8px;} </style>"), String)
+            strHTMLTableStyle = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyle", "<style> table#t01 {font-family: arial, sans-serif; border-collapse: collapse; width: 97%;} th#t01 {border: 1px solid #dddddd; text-align: left; padding: 8px; background-color: #dddddd} td#t01 {border: 1px solid #dddddd; text-align: left; padding: 8px;} </style>")
             strArgs = strArgs.Replace("%TableStyle%", strHTMLTableStyle)
 
             Dim strHTMLTableStyleEmailAddressesPreamble As String
@@ -780,12 +780,12 @@ CatchError:
             Dim strHTMLTableStyleKeywordsPreamble As String
             Dim strHTMLTableStyleKeywordsPost As String
 
-            strHTMLTableStyleEmailAddressesPreamble = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleEmailAddressesPreamble", ""), String)
-            strHTMLTableStyleEmailAddressesPost = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleEmailAddressesPost", ""), String)
-            strHTMLTableStyleAttachmentsPreamble = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleAttachmentsPreamble", ""), String)
-            strHTMLTableStyleAttachmentsPost = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleAttachmentsPost", ""), String)
-            strHTMLTableStyleKeywordsPreamble = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleKeywordsPreamble", ""), String)
-            strHTMLTableStyleKeywordsPost = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleKeywordsPost", ""), String)
+            strHTMLTableStyleEmailAddressesPreamble = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleEmailAddressesPreamble", "")
+            strHTMLTableStyleEmailAddressesPost = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleEmailAddressesPost", "")
+            strHTMLTableStyleAttachmentsPreamble = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleAttachmentsPreamble", "")
+            strHTMLTableStyleAttachmentsPost = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleAttachmentsPost", "")
+            strHTMLTableStyleKeywordsPreamble = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleKeywordsPreamble", "")
+            strHTMLTableStyleKeywordsPost = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTableStyleKeywordsPost", "")
 
             ' The style placeholders default to empty, so a row label like
             ' "%TableHTMLStyleEmailAddressesPreamble%Email
@@ -803,9 +803,9 @@ CatchError:
 
             ' The default preamble opens a two-column row holding a nested table, so %TableHTML%
             ' has to sit inside a table in the template.
-            strHTMLTablePreamble = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePreamble", "<tr colspan=""2""><td colspan=""2""><table id=""t01""><tr id=""t01""><th id=""t01"">Type</th><th id=""t01"">Email Address or Attachment</th></tr>"), String)
-            strHTMLTablePostText = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePostText", "</table>%TableHTMLPostTextMessage%</td></tr>"), String)
-            strHTMLTablePostTextMessage = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePostTextMessage", ""), String)
+            strHTMLTablePreamble = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePreamble", "<tr colspan=""2""><td colspan=""2""><table id=""t01""><tr id=""t01""><th id=""t01"">Type</th><th id=""t01"">Email Address or Attachment</th></tr>")
+            strHTMLTablePostText = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePostText", "</table>%TableHTMLPostTextMessage%</td></tr>")
+            strHTMLTablePostTextMessage = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "HTMLTablePostTextMessage", "")
 
             strHTMLTablePostText = strHTMLTablePostText.Replace("%TableHTMLPostTextMessage%", strHTMLTablePostTextMessage)
 
@@ -842,7 +842,7 @@ CatchError:
 
         On Error GoTo CatchError
 
-        Globals.WriteToLog("LimitNumberShown", "Raw ListOfRecipients: " & CStr(m_messageText), False)
+        Globals.WriteToLog("LimitNumberShown", "Raw ListOfRecipients: " & m_messageText, False)
 
         Dim arryOfRecipients() As String
         Dim strNewListofRecipients As String = ""
@@ -895,7 +895,7 @@ CatchError:
         ' CRITICAL THAT THIS OCCURS LAST!
         strNewListofRecipients = XMLEncode(strNewListofRecipients)
 
-        Globals.WriteToLog("LimitNumberShown", "New list of recipients: " & CStr(strNewListofRecipients), False)
+        Globals.WriteToLog("LimitNumberShown", "New list of recipients: " & strNewListofRecipients, False)
 
         m_messageText = strNewListofRecipients
 
@@ -912,17 +912,17 @@ CatchError:
     ''' </summary>
     Private Function ReadContents(ByVal fileName As String) As String
 
-        Dim rreader As StreamReader
+        Dim reader As StreamReader
 
         On Error GoTo CatchError
 
-        rreader = New StreamReader(fileName)
+        reader = New StreamReader(fileName)
 
-        ReadContents = rreader.ReadToEnd
+        ReadContents = reader.ReadToEnd
 
-        rreader.Close()
-        rreader.Dispose()
-        rreader = Nothing
+        reader.Close()
+        reader.Dispose()
+        reader = Nothing
 
         Exit Function
 
@@ -994,7 +994,7 @@ catchError:
             Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "cmdYes.Location.Y: " & CType(cmdYes.Location.Y, String), False)
             Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "cmdYes.Size: " & cmdYes.Size.ToString, False)
             Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "webBrowser1.Location.Y: " & CType(WebBrowser1.Location.Y, String), False)
-            Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "webBrowser.Size: " & CType(WebBrowser1.Size.ToString, String), False)
+            Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "webBrowser.Size: " & WebBrowser1.Size.ToString, False)
             Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "Me.Bottom: " & CType(Me.Bottom, String), False)
             Globals.WriteToLog("frmHTMLWarningPrompt.Resize", "Me.Height: " & CType(Me.Height, String), False)
 
@@ -1262,18 +1262,18 @@ CatchError:
 
         If flatStyleWanted = True Then
 
-            Dim colorText1 As String
+            Dim colorText As String
             Dim backColor As Color
 
             If cmdYes.Enabled = True Then
-                colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColor", "#427BBE"), String)
+                colorText = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColor", "#427BBE")
             Else
-                colorText1 = CType(GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColorDisabled", "#333333"), String)
+                colorText = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "ButtonBackColorDisabled", "#333333")
             End If
 
             ' Change appearance of buttons
-            Globals.WriteToLog("cmdYes_EnabledChanged", "RGB Color: " & colorText1, False)
-            backColor = Drawing.ColorTranslator.FromHtml(colorText1)
+            Globals.WriteToLog("cmdYes_EnabledChanged", "RGB Color: " & colorText, False)
+            backColor = Drawing.ColorTranslator.FromHtml(colorText)
             cmdYes.BackColor = backColor
 
         End If

@@ -92,7 +92,7 @@ ErrorHandler:
 	Private Sub frmSimpleYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		On Error GoTo ErrorHandler
 		Dim Height As Integer, Width As Integer
-		Dim DefaultSize As System.Drawing.Size
+		Dim savedSize As System.Drawing.Size
 		Dim eachItem As Integer
 		Dim myFont As Font
 
@@ -126,8 +126,8 @@ ErrorHandler:
 		Height = CInt(GetSetting(YSUtil_GetAppTitle(), m_section, "frmTextWarningPromptHeight", CStr(0)))
 		Width = CInt(GetSetting(YSUtil_GetAppTitle(), m_section, "frmTextWarningPromptWidth", CStr(0)))
 		If Height > 0 And Width > 0 Then
-			DefaultSize = New System.Drawing.Size(Width, Height)
-			Size = DefaultSize
+			savedSize = New System.Drawing.Size(Width, Height)
+			Size = savedSize
 		End If
 
 		myFont = lstExternalRecipients.Font

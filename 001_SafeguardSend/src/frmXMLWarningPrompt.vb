@@ -103,7 +103,7 @@ Public Class frmXMLWarningPrompt
 UI_ErrorHandler:
         Dim sMessage As String
         sMessage = "Error occurred.  Reason: " & Err.Description & " Error Number: {" & Err.Number & "}"
-        ElnetoShared.CYSUtil.YSUtil_MsgBox(sMessage, CType(0, MsgBoxResult), "SafeguardSendfrmXMLWarningPrompt.Ask")
+        ElnetoShared.CYSUtil.YSUtil_MsgBox(sMessage, MsgBoxStyle.OkOnly, "SafeguardSendfrmXMLWarningPrompt.Ask")
     End Function
 
 
@@ -152,10 +152,10 @@ UI_ErrorHandler:
             Dim oRand As New Random(Now().Millisecond)
             ' Next(1, 10) returns 1 to 9, and only 1 to 4 swap the buttons, so a swap happens 4
             ' times in 9.
-            Dim switches As Integer = oRand.Next(1, 10)
+            Dim randomValue As Integer = oRand.Next(1, 10)
             oRand = Nothing
-            WriteToLog("frmXMLWarningPromptHTML.Load", "Swapping button randomizer: " & switches, False)
-            If switches < 5 Then
+            WriteToLog("frmXMLWarningPromptHTML.Load", "Swapping button randomizer: " & randomValue, False)
+            If randomValue < 5 Then
                 boolSwitch = True
             End If
             If boolSwitch = True Then

@@ -72,7 +72,7 @@ Friend Class frmYesNoPrompt
 	
 	Public Function Ask(ByRef values As MsgBoxStyle, ByRef friendlyName As String, ByRef forceManualModal As Boolean) As MsgBoxResult
 		On Error GoTo Err_Ask
-		Dim exitCode As Integer
+		Dim retryCount As Integer
 		
 		' Set the title
 		Me.Text = friendlyName
@@ -89,9 +89,9 @@ Friend Class frmYesNoPrompt
 Err_Ask: 
 		' Only the first error 401 is cleared and its statement retried; any other error, or a
 		' second 401, shows a message and Ask returns 0, neither Yes nor No.
-		If (exitCode = 0) And (Err.Number = 401) Then
+		If (retryCount = 0) And (Err.Number = 401) Then
 			Err.Clear()
-			exitCode = exitCode + 1
+			retryCount = retryCount + 1
 			Resume 
 		End If
 		MsgBox("Error occurred.  Reason: " & Err.Description & " Error Number: {" & CStr(Err.Number) & "}", MsgBoxStyle.OkOnly, "SafeguardSend.Ask")
