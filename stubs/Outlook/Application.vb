@@ -191,7 +191,7 @@ Namespace Microsoft.Office.Interop.Outlook
         ''' <summary>Stand-in: the profile's user. Puts the user in the address book and makes the
         ''' default mail account.</summary>
         Public Sub SetCurrentUser(Name As String, SmtpAddress As String)
-            Dim entry As AddressEntry = m_addressEntries.Add("SMTP", Name, SmtpAddress)
+            m_addressEntries.Add("SMTP", Name, SmtpAddress)
             m_currentUser = New Recipient(Me, Nothing, SmtpAddress)
             m_currentUser.Resolve()
             m_accounts.Add(New Account(Name, SmtpAddress, m_currentUser))

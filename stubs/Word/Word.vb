@@ -362,7 +362,6 @@ Namespace Microsoft.Office.Interop.Word
             Dim sb As New StringBuilder()
             Dim depth As Integer = 0
             Dim skipDepth As Integer = -1
-            Dim skipNext As Integer = 0
             Dim i As Integer = 0
             Dim skipWords As String() = {"fonttbl", "colortbl", "stylesheet", "info", "pict", "header", "footer", "generator"}
             Do While i < rtf.Length

@@ -196,8 +196,8 @@ Public Class SafeguardSendConditionsTests
                                                   Next
                                                   big.Members.Add("SMTP", "x@example.com", "x@example.com")
                                               End Sub
-        Dim count As String = Rule("NumberOfRecipients", "NumberOfRecipients = " & threshold, "SeparateDLsWanted = True")
-        Assert.Equal({wentAhead, wentAhead}, SendEach(count, lists, Nothing, "To: Big; a@one.com", "To: Big; a@one.com"))
+        Dim countRule As String = Rule("NumberOfRecipients", "NumberOfRecipients = " & threshold, "SeparateDLsWanted = True")
+        Assert.Equal({wentAhead, wentAhead}, SendEach(countRule, lists, Nothing, "To: Big; a@one.com", "To: Big; a@one.com"))
     End Sub
 
 End Class
