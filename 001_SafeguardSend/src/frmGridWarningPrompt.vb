@@ -394,7 +394,7 @@ ErrHandler:
 
         l_errorNumber = 4
 
-        l_domain = SafeguardSendShared.Globals_Renamed.FetchDomain(m_listOfExternalAddresses.Item(e.Row + 1))
+        l_domain = SafeguardSendShared.SharedGlobals.FetchDomain(m_listOfExternalAddresses.Item(e.Row + 1))
 
         WriteToLog("FetchRowStyle", "Domain: " & l_domain, False)
 

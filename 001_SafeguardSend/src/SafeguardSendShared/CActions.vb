@@ -309,7 +309,7 @@ HandleError:
         Dim bRCLocal As Boolean
 
         ' Prompt wanted
-        Globals_Renamed.WriteToLog("PerformActions", "Display prompt wanted: " & m_displayPromptWanted, False)
+        SharedGlobals.WriteToLog("PerformActions", "Display prompt wanted: " & m_displayPromptWanted, False)
         ' Every later action depends on this prompt. If the user declines, nothing below runs and
         ' False goes back to the caller. When no prompt is wanted, sending stays allowed.
         If (m_displayPromptWanted) Then
@@ -321,7 +321,7 @@ HandleError:
 
         If (allowedToSend) Then
             ' CC/BCC wanted?
-            Globals_Renamed.WriteToLog("PerformActions", "Add CC/BCC wanted: " & m_ccbccWanted, False)
+            SharedGlobals.WriteToLog("PerformActions", "Add CC/BCC wanted: " & m_ccbccWanted, False)
             If (m_ccbccWanted) Then
                 allowedToSend = True
                 bRCLocal = CCIt(olItem)
@@ -329,7 +329,7 @@ HandleError:
             End If
 
             ' Add text to subject wanted?
-            Globals_Renamed.WriteToLog("PerformActions", "Add to subject wanted: " & m_addTextToSubjectWanted, False)
+            SharedGlobals.WriteToLog("PerformActions", "Add to subject wanted: " & m_addTextToSubjectWanted, False)
             If (m_addTextToSubjectWanted) Then
                 allowedToSend = True
                 bRCLocal = AddSubjectText(olItem, violationDetails)
@@ -337,7 +337,7 @@ HandleError:
             End If
 
             ' Add text to body wanted?
-            Globals_Renamed.WriteToLog("PerformActions", "Add text to body wanted: " & m_addTextToBodyWanted, False)
+            SharedGlobals.WriteToLog("PerformActions", "Add text to body wanted: " & m_addTextToBodyWanted, False)
             If (m_addTextToBodyWanted) Then
                 allowedToSend = True
                 bRCLocal = AddBodyText(myRDOMail, violationDetails)
@@ -345,7 +345,7 @@ HandleError:
             End If
 
             ' Invoke ShareFile encryption wanted
-            Globals_Renamed.WriteToLog("PerformActions", "Invoke ShareFile Encryption wanted: " & m_shareFileWanted, False)
+            SharedGlobals.WriteToLog("PerformActions", "Invoke ShareFile Encryption wanted: " & m_shareFileWanted, False)
             If (m_shareFileWanted) Then
                 allowedToSend = True
                 ' This clears any save requested by the CC, subject or body steps above, so when
@@ -355,12 +355,12 @@ HandleError:
             End If
 
             ' Stop the message wanted
-            Globals_Renamed.WriteToLog("PerformActions", "Stop message wanted: " & m_stopMessageWanted, False)
+            SharedGlobals.WriteToLog("PerformActions", "Stop message wanted: " & m_stopMessageWanted, False)
             If (m_stopMessageWanted) Then
                 allowedToSend = False
             End If
 
-            Globals_Renamed.WriteToLog("PerformActions", "Allow sending, save wanted: " & CStr(allowedToSend) & ", " & CStr(bSaveWanted), False)
+            SharedGlobals.WriteToLog("PerformActions", "Allow sending, save wanted: " & CStr(allowedToSend) & ", " & CStr(bSaveWanted), False)
 
             ' Nothing is saved when the message is stopped or when no step reported a change.
             If (allowedToSend And bSaveWanted) Then olItem.Save()
@@ -449,7 +449,7 @@ HandleError:
                 domain = domainNotInList.Item(index)
                 ' With ShowDomainsOnly, each entry becomes "@" plus the FetchDomain result, so
                 ' several addresses in one domain collapse to one entry after IsUnique.
-                If showDomainsOnly Then fullDomainName = "@" & Globals_Renamed.FetchDomain(domain) Else fullDomainName = domain
+                If showDomainsOnly Then fullDomainName = "@" & SharedGlobals.FetchDomain(domain) Else fullDomainName = domain
                 If IsUnique(fullDomainName, myUC) Then
                     listOfEmailAddressesLAOnePerLine = listOfEmailAddressesLAOnePerLine & fullDomainName
                     listOfEmailAddressesLA = listOfEmailAddressesLA & fullDomainName
@@ -471,7 +471,7 @@ HandleError:
                     listOfEmailAddressesLA = listOfEmailAddressesLA & "; "
                 End If
                 domain = domainNotInList.Item(index)
-                If showDomainsOnly Then fullDomainName = "@" & Globals_Renamed.FetchDomain(domain) Else fullDomainName = domain
+                If showDomainsOnly Then fullDomainName = "@" & SharedGlobals.FetchDomain(domain) Else fullDomainName = domain
                 If IsUnique(fullDomainName, myUC) Then
                     listOfEmailAddressesLAOnePerLine = listOfEmailAddressesLAOnePerLine & fullDomainName
                     listOfEmailAddressesLA = listOfEmailAddressesLA & fullDomainName
@@ -491,7 +491,7 @@ HandleError:
                     listOfEmailAddressesLA = listOfEmailAddressesLA & "; "
                 End If
                 domain = domainNotInList.Item(index)
-                If showDomainsOnly Then fullDomainName = "@" & Globals_Renamed.FetchDomain(domain) Else fullDomainName = domain
+                If showDomainsOnly Then fullDomainName = "@" & SharedGlobals.FetchDomain(domain) Else fullDomainName = domain
                 If IsUnique(fullDomainName, myUC) Then
                     listOfEmailAddressesLAOnePerLine = listOfEmailAddressesLAOnePerLine & fullDomainName
                     listOfEmailAddressesLA = listOfEmailAddressesLA & fullDomainName
@@ -612,12 +612,12 @@ HandleError:
         If numberOfReplies > 0 Then
             numberOfRepliesText = GetSetting(YSUtil_GetAppTitle, "SafeguardSend", "ActionNumberOfRepliesHighThresholdText", "")
             numberOfRepliesText = numberOfRepliesText.Replace("%NumberOfReplies%", CStr(numberOfReplies))
-            Globals_Renamed.WriteToLog("DisplayPrompt", "NumberOfRepliesText (High): " & numberOfRepliesText, False)
+            SharedGlobals.WriteToLog("DisplayPrompt", "NumberOfRepliesText (High): " & numberOfRepliesText, False)
         Else
             If numberOfRepliesLow > 0 Then
                 numberOfRepliesText = GetSetting(YSUtil_GetAppTitle, "SafeguardSend", "ActionNumberOfRepliesLowThresholdText", "")
                 numberOfRepliesText = numberOfRepliesText.Replace("%NumberOfReplies%", CStr(numberOfRepliesLow))
-                Globals_Renamed.WriteToLog("DisplayPrompt", "NumberOfRepliesText (Low): " & numberOfRepliesText, False)
+                SharedGlobals.WriteToLog("DisplayPrompt", "NumberOfRepliesText (Low): " & numberOfRepliesText, False)
             End If
         End If
 
@@ -645,7 +645,7 @@ HandleError:
 
         sMessage = sMessage.Replace("%Date%", dateNow)
         sMessage = sMessage.Replace("%Time%", timeNow)
-        Globals_Renamed.WriteToLog("CActions.DisplayPrompt", "Display message: " & sMessage, False)
+        SharedGlobals.WriteToLog("CActions.DisplayPrompt", "Display message: " & sMessage, False)
 
         ' Only the Standard branch can set this to True. Every other style leaves it False.
         m_cancelWanted = False
@@ -783,7 +783,7 @@ HandleError:
                 bAllowedToSend = True
             End If
 
-            Globals_Renamed.WriteToLog("DisplayPrompt", "AllowedToSend: " & CStr(bAllowedToSend), False)
+            SharedGlobals.WriteToLog("DisplayPrompt", "AllowedToSend: " & CStr(bAllowedToSend), False)
 
             frmBPrompt.Close()
             frmBPrompt.Dispose()
@@ -807,7 +807,7 @@ HandleError:
                 bAllowedToSend = True
             End If
 
-            Globals_Renamed.WriteToLog("DisplayPrompt", "AllowedToSend: " & CStr(bAllowedToSend), False)
+            SharedGlobals.WriteToLog("DisplayPrompt", "AllowedToSend: " & CStr(bAllowedToSend), False)
             frmHPrompt.Close()
             frmHPrompt.Dispose()
             frmHPrompt = Nothing
@@ -858,9 +858,9 @@ HandleError:
 
         sCCBCCRecipients = Me.m_ccbccRecipients
         If (Me.m_ccbcc = rdoMailRecipientType.olBCC) Then
-            Globals_Renamed.WriteToLog("CCIt", "Preparing BCC to " & sCCBCCRecipients, False)
+            SharedGlobals.WriteToLog("CCIt", "Preparing BCC to " & sCCBCCRecipients, False)
         Else
-            Globals_Renamed.WriteToLog("CCIt", "Preparing to CC to " & sCCBCCRecipients, False)
+            SharedGlobals.WriteToLog("CCIt", "Preparing to CC to " & sCCBCCRecipients, False)
         End If
 
         lineToContinue = 6
@@ -891,9 +891,9 @@ HandleError:
                 ' sending.
                 bResolved = oRecipient.Resolve
                 If (bResolved) Then
-                    Globals_Renamed.WriteToLog("CCIt", "Successfully added " & sRecipient & " as a recipient", False)
+                    SharedGlobals.WriteToLog("CCIt", "Successfully added " & sRecipient & " as a recipient", False)
                 Else
-                    Globals_Renamed.WriteToLog("CCIt", "Failed to resolve address '" & sRecipient & "'...sending message anyway", False)
+                    SharedGlobals.WriteToLog("CCIt", "Failed to resolve address '" & sRecipient & "'...sending message anyway", False)
                 End If
 
                 lineToContinue = 14
@@ -908,16 +908,16 @@ HandleError:
 
             oRecipient = oRecipients.Add(sRecipient)
             If (oRecipient Is Nothing) Then
-                Globals_Renamed.WriteToLog("CCIt", "Error occurred.  Failed to create recipient with address '" & sRecipient & "'", False)
+                SharedGlobals.WriteToLog("CCIt", "Error occurred.  Failed to create recipient with address '" & sRecipient & "'", False)
             Else
                 lineToContinue = 16
                 oRecipient.Type = oType
                 lineToContinue = 18
                 bResolved = oRecipient.Resolve
                 If (bResolved) Then
-                    Globals_Renamed.WriteToLog("CCIt", "Successfully added " & CStr(sRecipient) & " as a recipient", False)
+                    SharedGlobals.WriteToLog("CCIt", "Successfully added " & CStr(sRecipient) & " as a recipient", False)
                 Else
-                    Globals_Renamed.WriteToLog("CCIt", "Failed to resolve address '" & CStr(sRecipient) & "'...sending message anyway", False)
+                    SharedGlobals.WriteToLog("CCIt", "Failed to resolve address '" & CStr(sRecipient) & "'...sending message anyway", False)
                 End If
 
                 ' True only when the last recipient was created. That result tells PerformActions
@@ -1063,7 +1063,7 @@ HandleError:
         Dim controlIndex As Integer
 
         buttonText = Me.m_shareFileButtonText
-        Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Looking for button text: " & buttonText, False)
+        SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Looking for button text: " & buttonText, False)
 
         ' The application is taken from the first item seen and reused on later calls.
         If m_olApp Is Nothing Then m_olApp = olItem.Application
@@ -1080,14 +1080,14 @@ HandleError:
         Dim bodyText As String
         For controlIndex = 1 To controlCount
             safeRibbonControl = safeRibbonControls.Item(controlIndex)
-            Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
+            SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
             ' The control's Name must equal ShareFileButtonText. There is no Exit For, so every
             ' matching control is executed.
             If (safeRibbonControl.Name = buttonText) Then
-                Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Invoking Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
+                SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Invoking Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
                 safeRibbonControl.Execute()
                 bRC = True
-                Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Delay Start", False)
+                SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Delay Start", False)
                 ' After the button runs, messages are pumped with DoEvents for five seconds. Other
                 ' Outlook events can run during this wait.
                 pauseUntil = Now.AddSeconds(5)
@@ -1095,11 +1095,11 @@ HandleError:
                 Do While pauseStatus
                     If Now >= pauseUntil Then pauseStatus = False
                     System.Windows.Forms.Application.DoEvents()
-                    Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Checking Control Name: " & safeRibbonControl.Name & "; Attachments.Count: " & olItem.Attachments.Count, False)
+                    SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Checking Control Name: " & safeRibbonControl.Name & "; Attachments.Count: " & olItem.Attachments.Count, False)
                     bodyText = olItem.Body
                 Loop
-                Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Checking Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
-                Globals_Renamed.WriteToLog("InvokeShareFileEncryption", "Delay End", False)
+                SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Checking Control Name: " & safeRibbonControl.Name & " Description: " & safeRibbonControl.Description, False)
+                SharedGlobals.WriteToLog("InvokeShareFileEncryption", "Delay End", False)
             End If
             safeRibbonControl = Nothing
         Next
@@ -1244,10 +1244,10 @@ HandleError:
                             Else
                                 Try
                                     listOfAddresses.Add(oRecipients(i).AddressEntry.Address)
-                                    Globals_Renamed.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Address, False)
+                                    SharedGlobals.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Address, False)
                                 Catch ex1 As System.Exception
                                     listOfAddresses.Add(oRecipients(i).AddressEntry.Name)
-                                    Globals_Renamed.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Name, False)
+                                    SharedGlobals.WriteToLog("GetListOfNonDLEmailAddress", "Email Added " & oRecipients(i).Name, False)
                                 End Try
                             End If
                         End If
@@ -1257,7 +1257,7 @@ HandleError:
             Catch ex2 As System.Exception
                 ' An error partway through keeps the addresses gathered so far.
                 Try
-                    Globals_Renamed.WriteToLog("GetListOfNonDLEmailAddress", "Email Contact Group Deleted " & oRecipients(i).Name, False)
+                    SharedGlobals.WriteToLog("GetListOfNonDLEmailAddress", "Email Contact Group Deleted " & oRecipients(i).Name, False)
                 Catch ex3 As System.Exception
                 End Try
                 Dim sMsg As String = "Error occurred at line " & lineToContinue & ".  Reason: " & Err.Description
@@ -1337,18 +1337,18 @@ HandleError:
                                     If (addresses(i).AddressEntry.Members.Item(j).DisplayType = Outlook.OlDisplayType.olUser) Then
                                         lineToContinue = 12
                                         olItem.Recipients.Add(addresses(i).AddressEntry.Members(j).Address)
-                                        Globals_Renamed.WriteToLog("ExpandAllDlsAndCreateList", "Email Address " & addresses(i).AddressEntry.Members.Item(j).Name, False)
+                                        SharedGlobals.WriteToLog("ExpandAllDlsAndCreateList", "Email Address " & addresses(i).AddressEntry.Members.Item(j).Name, False)
                                     Else
                                         lineToContinue = 14
                                         ' Nested groups are added by name. Recipients.Add creates
                                         ' To recipients, so the next pass finds and expands them.
                                         olItem.Recipients.Add(addresses(i).AddressEntry.Members(j).Name)
-                                        Globals_Renamed.WriteToLog("ExpandAllDlsAndCreateList", "Found Contact Group " & addresses(i).AddressEntry.Members.Item(j).Name, False)
+                                        SharedGlobals.WriteToLog("ExpandAllDlsAndCreateList", "Found Contact Group " & addresses(i).AddressEntry.Members.Item(j).Name, False)
                                     End If
                                 Next
                                 expandAgain = True
                                 lineToContinue = 16
-                                Globals_Renamed.WriteToLog("ExpandAllDlsAndCreateList", "Email Contact Group Deleted " & addresses(i).Name, False)
+                                SharedGlobals.WriteToLog("ExpandAllDlsAndCreateList", "Email Contact Group Deleted " & addresses(i).Name, False)
                                 addresses(i).Delete()
                                 Exit For
                             End If
@@ -1384,7 +1384,7 @@ HandleError:
 
 
         numberOfAttachments = attachments.Count
-        Globals_Renamed.WriteToLog("RemoveAttachment", "Checking " & CStr(numberOfAttachments) & " attachments", False)
+        SharedGlobals.WriteToLog("RemoveAttachment", "Checking " & CStr(numberOfAttachments) & " attachments", False)
         If (numberOfAttachments > 0) Then
             For i = numberOfAttachments To 1 Step -1
                 ' An error reading a single attachment is shown, and the loop moves on to the next
@@ -1405,7 +1405,7 @@ HandleError:
                 If Not (attachment Is Nothing) Then
                     If (AttachmentName = attachment.FileName) Then
                         attachment.Delete()
-                        Globals_Renamed.WriteToLog("RemoveAttachment", "Delete attachment '" & AttachmentName & "'", False)
+                        SharedGlobals.WriteToLog("RemoveAttachment", "Delete attachment '" & AttachmentName & "'", False)
                     End If
                     YSUtil_DestroyComObject(attachment)
                     attachment = Nothing

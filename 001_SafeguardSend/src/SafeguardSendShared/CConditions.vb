@@ -698,7 +698,7 @@ ErrorHandler:
                 mySender = Nothing
             End If
             Globals.WriteToLog("CheckRecipients", "Final SMTPAddress: " & mailAddressSMTP, False)
-            emailFromDomain = Globals_Renamed.FetchDomain(mailAddressSMTP)
+            emailFromDomain = SharedGlobals.FetchDomain(mailAddressSMTP)
             Globals.WriteToLog("CheckRecipients", "Final FromDomain: " & emailFromDomain, False)
             senderAddressEntry = Nothing
             tmpRDOSession = Nothing
@@ -1188,7 +1188,7 @@ ErrorHandler:
 
         j = 4
         If ConditionWanted(ConditionEnum.SendingToMoreThanOneExternalDomain) Then
-            Dim domain As String = Globals_Renamed.FetchDomain(emailSMTPAddress)
+            Dim domain As String = SharedGlobals.FetchDomain(emailSMTPAddress)
 
             If Not CheckAllowedDomainsList(domain) Then
                 'This domain is not in the allowed domain list
@@ -1245,8 +1245,8 @@ ErrorHandler:
         Dim userAllowedDomain As String
         Dim firewallDomainExistsInList As Boolean = False
 
-        cleanSMTPAddress = Globals_Renamed.StripQuotes(emailSMTPAddress)
-        emailToDomain = Globals_Renamed.FetchDomain(cleanSMTPAddress)
+        cleanSMTPAddress = SharedGlobals.StripQuotes(emailSMTPAddress)
+        emailToDomain = SharedGlobals.FetchDomain(cleanSMTPAddress)
 
         '---------- 1. Match Domains
         If Me.ConditionWanted(ConditionEnum.DomainMatching) Then

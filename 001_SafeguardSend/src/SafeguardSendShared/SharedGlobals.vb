@@ -2,7 +2,7 @@ Imports System.Collections.ObjectModel
 Imports ElnetoShared
 
 Namespace SafeguardSendShared
-Module Globals_Renamed
+Module SharedGlobals
 
     ''' <summary>
     ''' This is passed as the section to every WriteToLog call, so changing it moves where all log

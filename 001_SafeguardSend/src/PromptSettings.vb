@@ -2,7 +2,7 @@
 ''' Friend limits these members to this assembly, and module members can be used there without
 ''' qualifying them by the module name.
 ''' </summary>
-Friend Module Globals_Renamed
+Friend Module PromptSettings
 
     Public Const m_prefPromptForOutsideDomainsWanted As String = "PromptForOutsideDomainsWanted"
     Public Const m_prefListOfOutsideDomains As String = "ListOfOutsideDomains"
