@@ -67,7 +67,7 @@ Public Class frmMain
         m_timer.Start()
         InitializeMode(XDTransportMode.Compatibility)
         GiveFocusBack()
-        m_broadcast.SendToChannel("OutlookCommand", m_commandReady.ToString & Handle.ToString)
+        m_broadcast.SendToChannel("OutlookCommand", m_commandReady & Handle.ToString)
 
         Visible = False
         Cursor.Current = Cursors.Default
@@ -115,9 +115,9 @@ errHandler:
     Private Sub OnMessageReceived(ByVal sender As Object, ByVal e As XDMessageEventArgs) Handles m_listener.MessageReceived
 
         On Error GoTo errHandler
-        Dim channel As String = e.DataGram.Message
+        Dim message As String = e.DataGram.Message
 
-        m_queue.Enqueue(channel)
+        m_queue.Enqueue(message)
 VBErrorHandler:
 
         Exit Sub
@@ -133,13 +133,11 @@ errHandler:
         End If
         m_currentlyProcessing = True
 
-        Dim returnToWait As String
         Dim channelMessage As String
 
         If m_queue.Count > 0 Then
             WriteToLog("TimerTick", "Processing message")
-            returnToWait = m_queue.Dequeue
-            channelMessage = returnToWait
+            channelMessage = m_queue.Dequeue
             ProcessChannelMessage(channelMessage)
         End If
 
@@ -157,18 +155,18 @@ errHandler:
 
         On Error GoTo errHandler
 
-        Dim returnCommand As String
-        returnCommand = ChannelMessage.Substring(0, 1)
-        Dim returnData As String
-        returnData = ChannelMessage.Substring(1)
-        Select Case returnCommand
+        Dim command As String
+        command = ChannelMessage.Substring(0, 1)
+        Dim commandData As String
+        commandData = ChannelMessage.Substring(1)
+        Select Case command
             Case m_commandCheckSecurity
-                CheckForSecurity(returnData)
+                CheckForSecurity(commandData)
             Case m_commandCheckForSecurityThenUpdates
-                CheckForSecurity(returnData)
+                CheckForSecurity(commandData)
                 If Not HasReadVolLicx Then
                     WriteToLog("Check For Upgrades", ChannelMessage)
-                    CheckForUpgrades(returnData)
+                    CheckForUpgrades(commandData)
                 Else
                     WriteToLog("Do Not Check For Upgrades Has Volume LICX", ChannelMessage)
                 End If
@@ -179,7 +177,7 @@ errHandler:
 
                 If cfl.FileCount() = 0 Then
                     WriteToLog("Check For Upgrades", ChannelMessage)
-                    CheckForUpgrades(returnData)
+                    CheckForUpgrades(commandData)
                 Else
                     WriteToLog("Do Not Check For Upgrades Has Volume LICX", ChannelMessage)
                 End If
@@ -190,12 +188,12 @@ errHandler:
 
                 If cfl.FileCount() = 0 Then
                     WriteToLog("Check For Upgrades", ChannelMessage)
-                    CheckForUpgrades(returnData, True)
+                    CheckForUpgrades(commandData, True)
                 Else
                     WriteToLog("Do Not Check For Upgrades Has Volume LICX", ChannelMessage)
                 End If
             Case m_commandReady
-                m_broadcast.SendToChannel("OutlookCommand", m_commandReady.ToString & Handle.ToString)
+                m_broadcast.SendToChannel("OutlookCommand", m_commandReady & Handle.ToString)
             Case m_commandExit
                 WriteToLog("MessageReceived", "Exiting")
                 m_listener.UnRegisterChannel("TutisCommand")
@@ -298,7 +296,7 @@ errHandler:
 
         Dim returnValue As Boolean = False
 
-        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack.ToString)
+        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack)
 
         Return True
 
@@ -555,18 +553,15 @@ errHandler:
     End Function
 
     Private Sub CheckForUpgrades(ByVal myCommandData As String, Optional showProgress As Boolean = False)
-        Dim delimeters As String() = New String() {"; "}
         On Error GoTo errHandler
 
         Dim addIn As Long
-        Dim controlArray() As String
-        Dim myValue As String
+        Dim keyAndValue() As String
+        Dim userMessage As String
 
         Dim message As String
-        Dim addInVersion As String
-        Dim myDisplayString As String
         Dim response As String
-        Dim responseAA As Microsoft.VisualBasic.MsgBoxResult
+        Dim userResponse As Microsoft.VisualBasic.MsgBoxResult
         Dim lineNumber As Integer
 
         lineNumber = 2
@@ -594,27 +589,26 @@ errHandler:
 
         For addIn = myCommandSplit.GetLowerBound(0) To myCommandSplit.GetUpperBound(0)
             lineNumber = 820
-            controlArray = myCommandSplit(addIn).Split(New [Char]() {"="c})
+            keyAndValue = myCommandSplit(addIn).Split(New [Char]() {"="c})
 
-            WriteToLog("CheckForUpgrades", "KeyValueElement: " & controlArray(0))
+            WriteToLog("CheckForUpgrades", "KeyValueElement: " & keyAndValue(0))
 
             lineNumber = 830
-            WriteToLog("CheckForUpgrades", "KeyValueElement.Length: " & controlArray.Length)
-            If controlArray.Length > 1 Then
-                keyValues.Add(Trim(controlArray(0)), Trim(controlArray(1)))
+            WriteToLog("CheckForUpgrades", "KeyValueElement.Length: " & keyAndValue.Length)
+            If keyAndValue.Length > 1 Then
+                keyValues.Add(Trim(keyAndValue(0)), Trim(keyAndValue(1)))
             End If
 
             lineNumber = 840
         Next addIn
 
         lineNumber = 850
-        Dim addInVersion1 As String
+        Dim engineVersion As String
 
-        addInVersion1 = "ElnetoSoftwareEngine-v" & keyValues.Item("AddInVersion1")
+        engineVersion = "ElnetoSoftwareEngine-v" & keyValues.Item("AddInVersion1")
 
         lineNumber = 860
-        myDisplayString = myCommandData
-        response = update.IsNewUpgradeAvailableEx(addInVersion1, myDisplayString)
+        response = update.IsNewUpgradeAvailableEx(engineVersion, myCommandData)
         keyValues = Nothing
 
 
@@ -628,27 +622,27 @@ errHandler:
             For addIn = myCommandSplit.GetLowerBound(0) To myCommandSplit.GetUpperBound(0)
                 WriteToLog("CheckForUpgrades", "keyValue " & addIn & ": " & myCommandSplit(addIn))
                 lineNumber = 92
-                controlArray = myCommandSplit(addIn).Split(New [Char]() {"="c})
+                keyAndValue = myCommandSplit(addIn).Split(New [Char]() {"="c})
 
                 lineNumber = 93
-                If controlArray.Length > 1 Then
+                If keyAndValue.Length > 1 Then
                     lineNumber = 94
-                    keyValues.Add(Trim(controlArray(0)), Trim(controlArray(1)))
-                    If Trim(controlArray(0)) = "UserMessage" Then
-                        SaveSetting("ElnetoSoftware", "ElnetoSoftware", "UpgradUserMsg", Trim(controlArray(1)))
+                    keyValues.Add(Trim(keyAndValue(0)), Trim(keyAndValue(1)))
+                    If Trim(keyAndValue(0)) = "UserMessage" Then
+                        SaveSetting("ElnetoSoftware", "ElnetoSoftware", "UpgradUserMsg", Trim(keyAndValue(1)))
                     End If
                 End If
             Next addIn
 
             If response.StartsWith("UpgradeAvailable=No") Then
-                myValue = keyValues.Item("UserMessage")
+                userMessage = keyValues.Item("UserMessage")
                 lineNumber = 950
-                WriteToLog("CheckForUpgrades", "Informing user why no upgrade is available: " & myValue)
-                myValue = myValue.Replace("~", vbCrLf)
+                WriteToLog("CheckForUpgrades", "Informing user why no upgrade is available: " & userMessage)
+                userMessage = userMessage.Replace("~", vbCrLf)
                 Dim frmUpgradeAvailable As New frmUpgradeAvailableEx
-                frmUpgradeAvailable.txtMessage.Text = myValue
+                frmUpgradeAvailable.txtMessage.Text = userMessage
                 frmUpgradeAvailable.UpgradeAvailable = False
-                responseAA = frmUpgradeAvailable.ShowDialog()
+                userResponse = frmUpgradeAvailable.ShowDialog()
             Else
                 lineNumber = 960
                 Dim displayLabel As String = ""
@@ -659,30 +653,28 @@ errHandler:
                 lineNumber = 964
                 Dim downLoadLocation As String = keyValues.Item("UpgradeableURL")
                 lineNumber = 966
-                myValue = keyValues.Item("UserMessage")
-                myValue = myValue.Replace("~", vbCrLf)
+                userMessage = keyValues.Item("UserMessage")
+                userMessage = userMessage.Replace("~", vbCrLf)
 
                 lineNumber = 98
-                WriteToLog("CheckForUpgrades", "Asking to upgrade: " & myValue)
+                WriteToLog("CheckForUpgrades", "Asking to upgrade: " & userMessage)
                 Dim frmUpgradeAvailable As New frmUpgradeAvailableEx
                 frmUpgradeAvailable.UpgradeAvailable = True
-                frmUpgradeAvailable.txtMessage.Text = myValue
-                responseAA = frmUpgradeAvailable.ShowDialog(Me)
+                frmUpgradeAvailable.txtMessage.Text = userMessage
+                userResponse = frmUpgradeAvailable.ShowDialog(Me)
 
-                WriteToLog("CheckForUpgrades", "User Response: " & responseAA.ToString)
+                WriteToLog("CheckForUpgrades", "User Response: " & userResponse.ToString)
 
-                If responseAA = MsgBoxResult.Yes Then
+                If userResponse = MsgBoxResult.Yes Then
                     SaveSetting("ElnetoSoftware", "ElnetoSoftware", "UpgradingName", displayFriendlyName)
-                    frmUpgradeAvailable.txtMessage.Text = myValue
-                    Dim URL As String
-                    URL = downLoadLocation
-                    WriteToLog("CheckForUpgrades", "URL: " & URL & "; showProgress: " & showProgress)
+                    frmUpgradeAvailable.txtMessage.Text = userMessage
+                    WriteToLog("CheckForUpgrades", "URL: " & downLoadLocation & "; showProgress: " & showProgress)
                     lblInstructions.Text = "Downloading " & displayFriendlyName & " ....please wait"
                     TopLevel = True
                     Me.BringToFront()
                     Me.Refresh()
                     Me.Activate()
-                    update.InstallUpdate(m_broadcast, URL, showProgress)
+                    update.InstallUpdate(m_broadcast, downLoadLocation, showProgress)
                 End If
             End If
         Else
@@ -690,10 +682,10 @@ errHandler:
             If showProgress Then
                 YSUtil_LoadLanguageStrings(m_langStrings, "ElnetoSoftware")
                 Dim title As String = YSUtil_GetHelpForControl(m_langStrings, LangID_ElnetoSoftware.IDS_NoNewUpgradeAvailableCaption)
-                Dim message1 = YSUtil_GetHelpForControl(m_langStrings, LangID_ElnetoSoftware.IDS_NoNewUpgradeAvailableMsg)
+                message = YSUtil_GetHelpForControl(m_langStrings, LangID_ElnetoSoftware.IDS_NoNewUpgradeAvailableMsg)
 
                 Dim frmUpgradeCheckComplete As New frmUpgradeCheckComplete
-                frmUpgradeCheckComplete.lblInstructions.Text = message1
+                frmUpgradeCheckComplete.lblInstructions.Text = message
                 frmUpgradeCheckComplete.Text = title
                 frmUpgradeCheckComplete.Show()
                 frmUpgradeCheckComplete.TopLevel = True
