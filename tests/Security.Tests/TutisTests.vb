@@ -11,7 +11,7 @@ Public Class TutisTests
     Private Const m_engine As String = "ElnetoSoftwareEngine; ElnetoSoftware; AddInVersion1=2.0.0; "
     Private Const m_modules As String = "Safeguard Send; SafeguardSend; 5.0.0; Delete Stale Emails; DeleteStaleEmails; 1.0.0; Quick Print; QuickPrint; 1.0.0"
 
-    ' --- Tutis as a program (issue 2) ---
+    ' --- Tutis as a program ---
 
     <Fact>
     Public Sub Start_SendsFocusBackThenReadyWithItsHandle()
@@ -50,7 +50,7 @@ Public Class TutisTests
         End Using
     End Sub
 
-    ' --- Tutis as a program: what its program folder holds (issue 3) ---
+    ' --- Tutis as a program: what its program folder holds ---
 
     <Fact>
     Public Sub DuplicateLicFiles_SaveTheIdsTheirContentsMapToAndDisableTheRefused()
@@ -84,7 +84,7 @@ Public Class TutisTests
         End Using
     End Sub
 
-    ' --- frmMain in this process: security check (issue 3) ---
+    ' --- frmMain in this process: security check ---
 
     <Fact>
     Public Sub SecurityCheck_DisablesTheRefusedModulesAndOpensTheTrialScreen()
@@ -124,7 +124,7 @@ Public Class TutisTests
         End Using
     End Sub
 
-    ' --- frmMain in this process: upgrade check against the upgrade server (issue 3) ---
+    ' --- frmMain in this process: upgrade check against the upgrade server ---
 
     <Fact>
     Public Sub UpgradeCheckWithProgress_NoAnswer_ShowsCheckCompleteFromTheLanguageStrings()
