@@ -173,7 +173,7 @@ Public Class frmBasicWarningPrompt
         Me.Close()
     End Sub
 
-    Private Sub frmHTMLWarningPrompt_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmBasicWarningPrompt_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' The size is saved on every close, including when resizing is off. It is only read back
         ' under the condition in Load.
         SaveSetting(YSUtil_GetAppTitle, m_section, "frmHTMLWarningPromptHeight", CStr(Me.Size.Height))
@@ -204,7 +204,7 @@ AHError:
     End Function
 
 
-    Private Sub frmHTMLXMLWarningPrompt_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmBasicWarningPrompt_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         On Error GoTo ErrorHandler
 
         Dim titleText As String
@@ -514,7 +514,7 @@ AEError:
         WriteToLog("grdExternalRecipients.ValidateEdit", "Validate Edit Event for Row: " & e.Row, False)
     End Sub
 
-    Private Sub frmHTMLXMLWarningPrompt_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmBasicWarningPrompt_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         On Error GoTo ResizeError
         Dim allowResizing As Boolean
         Dim newLoc As Point

@@ -49,7 +49,7 @@ Friend Class frmGridWarningPrompt
     ''' The size is saved on every close, even when resizing is off. The next resizable prompt
     ''' restores that size.
     ''' </summary>
-    Private Sub frmSimpleYesNoPrompt_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmGridWarningPrompt_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "WindowGridSizeHeight", CStr(Me.Size.Height))
         SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "WindowGridSizeWidth", CStr(Me.Size.Width))
     End Sub

@@ -89,7 +89,7 @@ ErrorHandler:
 		SaveSetting(YSUtil_GetAppTitle(), m_section, "frmTextWarningPromptWidth", CStr(Size.Width))
 	End Sub
 
-	Private Sub frmSimpleYesNoPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+	Private Sub frmTextWarningPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		On Error GoTo ErrorHandler
 		Dim Height As Integer, Width As Integer
 		Dim savedSize As System.Drawing.Size

@@ -107,7 +107,7 @@ UI_ErrorHandler:
     End Function
 
 
-    Private Sub frmHTMLWarningPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+    Private Sub frmXMLWarningPrompt_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         On Error GoTo UI_ErrorHandler
         ' No stays the result for any close that bypasses cmdYes, such as the title-bar close box.
         m_response = MsgBoxResult.No

@@ -1295,7 +1295,7 @@ HandleError:
                         If addresses(i).AddressEntry IsNot Nothing Then
                             If addresses(i).AddressEntry.DisplayType <> Outlook.OlDisplayType.olUser Then hasDistributionList = True
                         End If
-                    Catch Exception As System.Exception
+                    Catch ex As System.Exception
                         Return Nothing
                     End Try
                 End If
